@@ -1,14 +1,9 @@
 ''' <summary>
 ''' Shared enums for the library; callers qualify them as Enums.Name.
 ''' </summary>
-Friend Class Enums
+Partial Public Class Enums
 
 #Region " Serial Base Properties Enums "
-
-    Enum BaseStatus
-        Connected
-        Disconnected
-    End Enum
 
     ''' <summary>
     ''' Each value is the character code of the ASCII letter that marks the message type on the
@@ -113,6 +108,108 @@ Friend Class Enums
         Text
         XML
         Database
+    End Enum
+
+#End Region
+
+#Region " Base Families "
+
+    Enum BaseType
+        ProVotePort
+        Ethernet
+        MyVote
+        Enjoy
+    End Enum
+
+    Enum MyVoteBaseType
+        USB
+        TCPIP
+    End Enum
+
+    ''' <summary>
+    ''' The state a MyVote base reports through BaseOnLine.
+    ''' </summary>
+    Enum MyVoteBaseState
+        Disconnected = 0
+        OnLine = 1
+    End Enum
+
+    Enum EnjoyBaseType
+        HID
+    End Enum
+
+    Enum EnjoyDeviceType
+        rf217
+        rf218
+        rf219
+    End Enum
+
+    Enum RFPower
+        RF_Default
+        RF_Low
+        RF_High
+    End Enum
+
+    Enum BaseMatchMode
+        Off
+        [On]
+    End Enum
+
+#End Region
+
+#Region " Question Types "
+
+    Enum QuestionType
+        None
+        Choices
+        TrueFalse
+        Grade
+        Sequence
+        Number
+        RushAnswer
+        Message
+        SignIn
+    End Enum
+
+    ' The SDKs take the modes below as numbers.
+    Enum StartMode
+        Immediate
+        Delayed
+    End Enum
+
+    Enum LessEnabled
+        No
+        Yes
+    End Enum
+
+    Enum ModifyMode
+        NotAllowed
+        Allowed
+    End Enum
+
+    Enum OptionsMode
+        Letters
+        Digits
+    End Enum
+
+    Enum SecrecyMode
+        Open
+        Secret
+    End Enum
+
+    Enum SignInMode
+        KeypadID
+        Code
+    End Enum
+
+    Enum TrueFalseMode
+        TrueFalse
+        YesNo
+    End Enum
+
+    Enum NumberMode
+        [Integer]
+        [Decimal]
     End Enum
 
 #End Region

@@ -1,4 +1,4 @@
-Namespace Enums
+Partial Public Class Enums
 Public Enum BaseStatus As Integer
     Created = 0
     Connect = 1
@@ -14,5 +14,9 @@ Public Enum BaseStatus As Integer
     OpenPoll = 6
     ClosePoll = 8
     ReqInfo = 9
+    Connected = 10
+    Disconnected = 11
+    Enabled = 12
+    Disabled = 13
 End Enum
-End Namespace
+End Class
