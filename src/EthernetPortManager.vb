@@ -64,13 +64,13 @@ Friend Class EthernetPortManager
 #Region " Receive data "
     Public Sub ParseMessage(ByVal stream As System.Net.Sockets.NetworkStream, ByVal bytesTotal As Long)
 
-        ' incomingBytes(bytesTotal) holds bytesTotal + 1 elements and is copied from ParsingLast +
-        ' 1, so the minus 2 keeps the last write at or below the top index. With ParsingLast 0:
-        ' 99999 asked, 100000 elements, written to 1..100000.
-        Dim available As Long = ParsingBuffer.Length - ParsingLast - 2
+        ' incomingBytes holds exactly the bytesTotal bytes read and is copied from ParsingLast + 1,
+        ' so the minus 1 keeps the last write at or below the top index. With ParsingLast 0:
+        ' 100000 asked, written to 1..100000.
+        Dim available As Long = ParsingBuffer.Length - ParsingLast - 1
         If bytesTotal > available Then bytesTotal = available
         If bytesTotal < 0 Then bytesTotal = 0
-        Dim incomingBytes(bytesTotal) As Byte
+        Dim incomingBytes(bytesTotal - 1) As Byte
         Dim FirstRun As Boolean = False
 
         If objParsingState = Enums.ParsingState.IDLE Then

@@ -302,7 +302,7 @@ Friend Class SerialPortManager
             End Try
 
             If returnPayload Then
-                Select Case objPayload.objMessageStatusCode
+                Select Case objPayload.StatusCode
                     Case Enums.MessageStatusCodes.MessageComplete
                         'If Message is Complete then Change the ParsingFirst as ParsingCurrent
                         ParsingFirst = ParsingCurrent
