@@ -227,7 +227,6 @@ Class Enjoy
                 Dim myThread As New System.Threading.Thread(AddressOf ConnectLocal)
                 myThread.IsBackground = True
                 myThread.SetApartmentState(System.Threading.ApartmentState.STA)
-                myThread.DisableComObjectEagerCleanup()
                 Dim baseSerial As String = String.Empty
 
                 myThread.Start()
@@ -289,7 +288,6 @@ Class Enjoy
             Dim myThread As New System.Threading.Thread(AddressOf ConnectLocal)
             myThread.IsBackground = True
             myThread.SetApartmentState(System.Threading.ApartmentState.STA)
-            myThread.DisableComObjectEagerCleanup()
 
             myThread.Start()
             myThread.Join()
@@ -410,7 +408,6 @@ Class Enjoy
             Dim myThread As New System.Threading.Thread(AddressOf ConnectLocal)
             myThread.IsBackground = True
             myThread.SetApartmentState(System.Threading.ApartmentState.STA)
-            myThread.DisableComObjectEagerCleanup()
 
             myThread.Start()
             myThread.Join()
@@ -1017,7 +1014,6 @@ Class Enjoy
             Dim myThread As New System.Threading.Thread(AddressOf ConnectLocal)
             myThread.IsBackground = True
             myThread.SetApartmentState(System.Threading.ApartmentState.STA)
-            myThread.DisableComObjectEagerCleanup()
 
             ' ConnectLocal does not use this argument; it reads _port, which was set from
             ' e.DeviceInstanceID above. It also reuses _minID/_maxID as left by the file lookup.
