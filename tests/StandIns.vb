@@ -53,9 +53,12 @@ Friend Module StandIns
         Return link
     End Function
 
+    ''' <summary>
+    ''' Ends the processes with SIGTERM, on which socat removes the links it made.
+    ''' </summary>
     Sub [Stop](ByVal ParamArray processes As Process())
         For Each running As Process In processes
-            If Not running.HasExited Then running.Kill()
+            If Not running.HasExited Then Process.Start("kill", running.Id.ToString()).WaitForExit()
             running.WaitForExit()
         Next
     End Sub
