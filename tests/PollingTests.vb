@@ -70,8 +70,11 @@ Public Class PollingTests
         controller.OpenPolling(4, pollID)
         Assert.True(WaitUntil(Function() controller.ResponseList.Count = 9))
         controller.ClosePolling()
+        controller.OpenPolling(New Grade, pollID)
+        Assert.True(WaitUntil(Function() controller.ResponseList.Count = 12))
+        controller.ClosePolling()
 
-        Assert.Equal(9, controller.GetResponsesAgainstPollID(False, pollID).Count)
+        Assert.Equal(12, controller.GetResponsesAgainstPollID(False, pollID).Count)
         Assert.Equal(3, controller.GetResponsesAgainstPollID(True, pollID).Count)
     End Sub
 

@@ -22,6 +22,7 @@ Module Program
     Private presses As New List(Of Integer())
     Private output As Stream
     Private pressesRun As Integer = 0
+    Private ReadOnly writing As New Object
 
     Sub Main(ByVal args As String())
         baseID = CByte(args(1))
@@ -110,7 +111,7 @@ Module Program
             message(index) = data(index)
         Next
         Dim frame As Byte() = message.FormatForSending()
-        SyncLock message.GetType()
+        SyncLock writing
             output.Write(frame, 0, frame.Length)
             output.Flush()
         End SyncLock

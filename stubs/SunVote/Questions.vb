@@ -44,6 +44,17 @@ Public MustInherit Class Question
 
 End Class
 
+''' <summary>
+''' A question whose presses report their value and the time since the start.
+''' </summary>
+Public MustInherit Class TimedQuestion
+    Inherits Question
+    Public Event KeyStatus(ByVal baseTag As String, ByVal keyID As Integer, ByVal keyValue As String, ByVal keyTime As Double)
+    Friend Overrides Sub RaiseKeyStatus(ByVal key As BaseConnection.SimulatedKey, ByVal keyTime As Double)
+        RaiseEvent KeyStatus(key.BaseID.ToString(), key.KeyID, key.Value, keyTime)
+    End Sub
+End Class
+
 Public Class SignIn
     Inherits Question
     Public Event KeyStatus(ByVal baseTag As String, ByVal keyID As Integer, ByVal valueType As Integer, ByVal keyValue As String)
@@ -53,23 +64,15 @@ Public Class SignIn
 End Class
 
 Public Class Choices
-    Inherits Question
+    Inherits TimedQuestion
     Public Property LessEnabled As Integer
     Public Property Options As Integer
     Public Property OptionsMode As Integer
     Public Property OptionalN As Integer
-    Public Event KeyStatus(ByVal baseTag As String, ByVal keyID As Integer, ByVal keyValue As String, ByVal keyTime As Double)
-    Friend Overrides Sub RaiseKeyStatus(ByVal key As BaseConnection.SimulatedKey, ByVal keyTime As Double)
-        RaiseEvent KeyStatus(key.BaseID.ToString(), key.KeyID, key.Value, keyTime)
-    End Sub
 End Class
 
 Public Class TrueFalse
-    Inherits Question
-    Public Event KeyStatus(ByVal baseTag As String, ByVal keyID As Integer, ByVal keyValue As String, ByVal keyTime As Double)
-    Friend Overrides Sub RaiseKeyStatus(ByVal key As BaseConnection.SimulatedKey, ByVal keyTime As Double)
-        RaiseEvent KeyStatus(key.BaseID.ToString(), key.KeyID, key.Value, keyTime)
-    End Sub
+    Inherits TimedQuestion
 End Class
 
 Public Class Grade
@@ -82,34 +85,22 @@ Public Class Grade
 End Class
 
 Public Class Sequence
-    Inherits Question
+    Inherits TimedQuestion
     Public Property LessEnabled As Integer
     Public Property OptionsMode As Integer
     Public Property OptionalN As Integer
     Public Property OptionalCount As Integer
-    Public Event KeyStatus(ByVal baseTag As String, ByVal keyID As Integer, ByVal keyValue As String, ByVal keyTime As Double)
-    Friend Overrides Sub RaiseKeyStatus(ByVal key As BaseConnection.SimulatedKey, ByVal keyTime As Double)
-        RaiseEvent KeyStatus(key.BaseID.ToString(), key.KeyID, key.Value, keyTime)
-    End Sub
 End Class
 
 Public Class Number
-    Inherits Question
+    Inherits TimedQuestion
     Public Property Min As Integer
     Public Property Max As Integer
     Public Property [Default] As Integer
-    Public Event KeyStatus(ByVal baseTag As String, ByVal keyID As Integer, ByVal keyValue As String, ByVal keyTime As Double)
-    Friend Overrides Sub RaiseKeyStatus(ByVal key As BaseConnection.SimulatedKey, ByVal keyTime As Double)
-        RaiseEvent KeyStatus(key.BaseID.ToString(), key.KeyID, key.Value, keyTime)
-    End Sub
 End Class
 
 Public Class RushAnswer
-    Inherits Question
-    Public Event KeyStatus(ByVal baseTag As String, ByVal keyID As Integer, ByVal keyValue As String, ByVal keyTime As Double)
-    Friend Overrides Sub RaiseKeyStatus(ByVal key As BaseConnection.SimulatedKey, ByVal keyTime As Double)
-        RaiseEvent KeyStatus(key.BaseID.ToString(), key.KeyID, key.Value, keyTime)
-    End Sub
+    Inherits TimedQuestion
 End Class
 
 ''' <summary>
