@@ -89,14 +89,13 @@ Partial Public Class Enums
 #Region " Logging "
 
     ''' <summary>
-    ''' WriteEventLog casts these by number to EventLogEntryType, so reordering changes the entry
-    ''' type written.
+    ''' Numbered like EventLogEntryType, since WriteEventLog casts these by number to it.
     ''' </summary>
     Enum LogType
-        Information
-        Warning
-        Errors
-        Enhanced
+        Information = 4
+        Warning = 2
+        Errors = 1
+        Enhanced = 8
     End Enum
 
     ''' <summary>

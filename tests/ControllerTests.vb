@@ -62,4 +62,18 @@ Public Class ControllerTests
         Assert.Contains("Requesting base info of 7", File.ReadAllText(logFile))
     End Sub
 
+    <Fact>
+    Public Sub With_LogTarget_Logging_the_event_log_gets_an_entry_of_the_message's_type()
+        Dim baseAddress As String = Guid.NewGuid().ToString()
+        Config.LogTarget = Enums.Target.Logging
+        Try
+            Call New BaseController().RequestBaseInformation(baseAddress)
+        Finally
+            Config.LogTarget = Enums.Target.None
+        End Try
+        Dim entries As IEnumerable(Of EventLogEntry) = New EventLog("Application").Entries.Cast(Of EventLogEntry)()
+        Dim entry As EventLogEntry = entries.First(Function(e) e.Message.Contains("Requesting base info of " & baseAddress))
+        Assert.Equal({"MelreTor", "Information"}, {entry.Source, entry.EntryType.ToString()})
+    End Sub
+
 End Class
