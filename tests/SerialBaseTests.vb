@@ -126,18 +126,27 @@ Public Class SerialBaseTests
     End Sub
 
     <Fact>
-    Public Sub ConnectAllProVoteBases_probes_every_serial_port_and_connects_the_base()
+    Public Sub ConnectAllProVoteBases_and_ConnectAllBases_when_asked_probe_every_serial_port_and_connect_the_base()
         ' Serial port names on this machine start with /dev/tty; the base's holds "com" too.
         Const probedPort As String = "/dev/ttyUSBcom9"
+        Dim askFile As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Dorravo", "ProvoteClicked.txt")
         Dim link As Process = StartSerialLink(probedPort, Device)
         Dim standIn As Process = StartBase(Device & " 4 2 1.3 5A0102 1")
         Dim controller As New BaseController()
         controller.EnforceLicensing = False
+        Dim baseConnected = Function() controller.GetBases(True).Any(Function(b) b.BaseID = probedPort AndAlso b.SerialNumber = "5A0102" AndAlso b.IsConnected)
         Try
             Threading.Thread.Sleep(500)
             controller.ConnectAllProVoteBases()
-            Assert.True(WaitUntil(Function() controller.GetBases(True).Any(Function(b) b.BaseID = probedPort AndAlso b.SerialNumber = "5A0102")))
+            Assert.True(WaitUntil(baseConnected))
+
+            controller.DisconnectAllBases()
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(askFile))
+            IO.File.WriteAllText(askFile, "1")
+            controller.ConnectAllBases()
+            Assert.True(WaitUntil(baseConnected))
         Finally
+            If IO.File.Exists(askFile) Then IO.File.Delete(askFile)
             controller.DisconnectAllBases()
             [Stop](standIn, link)
         End Try
