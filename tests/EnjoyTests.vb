@@ -10,23 +10,19 @@ Public Class EnjoyTests
 
     Private Shared ReadOnly RangeFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Dorravo", "EnjoyKeypadIDMinMaxRanges")
 
-    Private Shared Function EnjoyController(ByVal reported As List(Of String)) As BaseController
+    Private Shared Function EnjoyController() As BaseController
         Environment.SetEnvironmentVariable("RF21X_BASES", "E1001,E1002")
         Environment.SetEnvironmentVariable("RF21X_KEYS", "E1001:5:A,E1001:20:B,E1002:7:C")
         Dim controller As New BaseController()
         controller.EnforceLicensing = False
-        AddHandler controller.OnBaseProperties,
-            Sub(portName As String, baseID As Long, baseAddress As Long, firmwareMajor As Long, firmwareMinor As Long, serial As String, pollingMode As Long, ByRef groups As PollingGroup)
-                reported.Add(portName & "=" & serial)
-            End Sub
         Return controller
     End Function
 
     <Fact>
     Public Sub ConnectAllEnjoyBases_reports_each_base_and_a_poll_collects_from_enabled_bases_only()
         If File.Exists(RangeFile) Then File.Delete(RangeFile)
-        Dim reported As New List(Of String)
-        Dim controller As BaseController = EnjoyController(reported)
+        Dim controller As BaseController = EnjoyController()
+        Dim reported As List(Of String) = PropertiesReported(controller)
         controller.ConnectAllEnjoyBases()
         Assert.Equal({"hid://E1001=E1001", "hid://E1002=E1002"}, reported)
 
@@ -42,8 +38,8 @@ Public Class EnjoyTests
     <Fact>
     Public Sub ConnectAllBases_reports_the_Enjoy_bases_without_scanning_MyVote()
         Environment.SetEnvironmentVariable("SUNVOTE_BASES", "1=5A0001")
-        Dim reported As New List(Of String)
-        Dim controller As BaseController = EnjoyController(reported)
+        Dim controller As BaseController = EnjoyController()
+        Dim reported As List(Of String) = PropertiesReported(controller)
         Dim counts As String = Nothing
         AddHandler controller.HardwareInitializationComplete, Sub(enabled As Integer, detected As Integer) counts = enabled & "/" & detected
         controller.ConnectAllBases()
@@ -56,7 +52,7 @@ Public Class EnjoyTests
     <Fact>
     Public Sub ConnectEnjoy_stores_the_keypad_range_that_a_later_scan_reads()
         If File.Exists(RangeFile) Then File.Delete(RangeFile)
-        Dim controller As BaseController = EnjoyController(New List(Of String))
+        Dim controller As BaseController = EnjoyController()
         Assert.True(controller.ConnectEnjoy(Enums.EnjoyDeviceType.rf219, "hid://E1001", 1, 10))
         Assert.Equal({"EnjoyBaseHid=hid://E1001,MinID=1,MaxID=10"}, File.ReadAllLines(RangeFile))
         Assert.True(controller.ConnectEnjoy(Enums.EnjoyDeviceType.rf217, "hid://E1001", 1, 30))
@@ -64,7 +60,7 @@ Public Class EnjoyTests
         Assert.False(controller.ConnectEnjoy(Enums.EnjoyDeviceType.rf219, "hid://E9999", 1, 10))
         controller.ConnectEnjoy(Enums.EnjoyDeviceType.rf219, "hid://E1001", 1, 10)
 
-        Dim scanning As BaseController = EnjoyController(New List(Of String))
+        Dim scanning As BaseController = EnjoyController()
         scanning.ConnectAllEnjoyBases()
         scanning.OpenPolling()
         Assert.True(WaitUntil(Function() scanning.ResponseList.Count = 2))
@@ -77,7 +73,7 @@ Public Class EnjoyTests
 
     <Fact>
     Public Sub The_serial_number_written_is_read_back_until_reset_and_KeypadSetConfig_sets_a_keypad()
-        Dim controller As BaseController = EnjoyController(New List(Of String))
+        Dim controller As BaseController = EnjoyController()
         controller.ConnectAllEnjoyBases()
         Assert.True(controller.SetBaseProperties("hid://E1001", "ABC123"))
         Dim serial As String = Nothing
@@ -94,8 +90,8 @@ Public Class EnjoyTests
 
     <Fact>
     Public Sub Unplugging_a_base_raises_OnBaseDisconnect_and_plugging_it_in_reports_it_again()
-        Dim reported As New List(Of String)
-        Dim controller As BaseController = EnjoyController(reported)
+        Dim controller As BaseController = EnjoyController()
+        Dim reported As List(Of String) = PropertiesReported(controller)
         Dim disconnected As New List(Of String)
         AddHandler controller.OnBaseDisconnect, Sub(baseID As Long, serial As String) disconnected.Add(serial)
         controller.ConnectAllEnjoyBases()

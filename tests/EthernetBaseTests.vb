@@ -24,17 +24,11 @@ Public Class EthernetBaseTests
                               End Function))
         Dim controller As New BaseController()
         controller.EnforceLicensing = False
-        Dim serials As New List(Of String)
-        AddHandler controller.OnBaseProperties,
-            Sub(portName As String, baseID As Long, baseAddress As Long, firmwareMajor As Long, firmwareMinor As Long, serial As String, pollingMode As Long, ByRef groups As PollingGroup)
-                SyncLock serials
-                    serials.Add(portName & " " & baseID & " " & serial)
-                End SyncLock
-            End Sub
+        Dim serials As List(Of String) = PropertiesReported(controller)
         Try
             controller.Connect(Address)
             Assert.True(WaitUntil(Function() serials.Count = 1))
-            Assert.Equal("127.0.0.1 6 00BEEF", serials(0))
+            Assert.Equal("127.0.0.1=00BEEF", serials(0))
             Assert.True(controller.GetPollingGroups(Address).TwoHundredOneToThreeHundred)
 
             Dim pollID As String = controller.OpenPolling()

@@ -6,15 +6,6 @@ Imports Xunit
 ''' </summary>
 Public Class MyVoteTests
 
-    Private Shared Function PropertiesReported(ByVal controller As BaseController) As List(Of String)
-        Dim reported As New List(Of String)
-        AddHandler controller.OnBaseProperties,
-            Sub(portName As String, baseID As Long, baseAddress As Long, firmwareMajor As Long, firmwareMinor As Long, serial As String, pollingMode As Long, ByRef groups As PollingGroup)
-                reported.Add(portName & "=" & serial)
-            End Sub
-        Return reported
-    End Function
-
     <Fact>
     Public Sub ConnectAllMyVoteBases_and_Connect_report_each_simulated_base()
         Dim controller As BaseController = MyVoteController()

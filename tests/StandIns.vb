@@ -24,6 +24,20 @@ Friend Module StandIns
     End Function
 
     ''' <summary>
+    ''' Collects "port=serial" for each base the controller reports, as it reports them.
+    ''' </summary>
+    Function PropertiesReported(ByVal controller As BaseController) As List(Of String)
+        Dim reported As New List(Of String)
+        AddHandler controller.OnBaseProperties,
+            Sub(portName As String, baseID As Long, baseAddress As Long, firmwareMajor As Long, firmwareMinor As Long, serial As String, pollingMode As Long, ByRef groups As PollingGroup)
+                SyncLock reported
+                    reported.Add(portName & "=" & serial)
+                End SyncLock
+            End Sub
+        Return reported
+    End Function
+
+    ''' <summary>
     ''' A controller with MyVote bases 1 and 3 connected; licensing is off.
     ''' </summary>
     Function MyVoteController(Optional ByVal keys As String = "1:12:A,1:13:B,3:7:C") As BaseController
