@@ -1266,13 +1266,19 @@ Public Class BaseController
                 ' record with the same key is reused, so its IsEnabled setting survives
                 ' reconnection.
                 Dim baseExists As Boolean = False
-                For Each knownBase As Base In _baseList
-                    If knownBase.BaseID = portAddress Then
-                        newBase = knownBase
-                        baseExists = True
-                        Exit For
+                SyncLock _baseList
+                    For Each knownBase As Base In _baseList
+                        If knownBase.BaseID = portAddress Then
+                            newBase = knownBase
+                            baseExists = True
+                            Exit For
+                        End If
+                    Next
+                    If Not baseExists Then
+                        newBase.BaseID = portAddress
+                        _baseList.Add(newBase)
                     End If
-                Next
+                End SyncLock
                 newBase.SerialNumber = baseSerialNumber
                 newBase.Licensed = isBaseLicensed
                 ' Connected status follows the licence result, so an unlicensed base is listed as
@@ -1281,8 +1287,6 @@ Public Class BaseController
                 ' A newly seen base is always enabled. A known base gets its previous enabled
                 ' state pushed back to the device.
                 If Not baseExists Then
-                    newBase.BaseID = portAddress
-                    _baseList.Add(newBase)
                     If baseType = Enums.BaseType.MyVote Then
                         EnableMyVoteBase(portAddress)
                     ElseIf baseType = Enums.BaseType.Enjoy Then

@@ -126,6 +126,28 @@ Public Class SerialBaseTests
     End Sub
 
     <Fact>
+    Public Sub Two_unlicensed_bases_connected_together_are_both_listed_and_a_poll_collects_nothing()
+        Dim links As Process() = {StartSerialLink(Port, Device), StartSerialLink("/tmp/com8", "/tmp/dev8")}
+        Dim standIns As Process() = {StartBase(Device & " 4 2 1.3 5A0102 1 101:3,215:1"), StartBase("/tmp/dev8 5 3 1.3 5A0999 1 33:2")}
+        Dim controller As New BaseController()
+        controller.LicenseFolderPath = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
+        controller.SetAppID(1)
+        Try
+            Threading.Thread.Sleep(500)
+            controller.Connect(Port & ",/tmp/com8")
+            Assert.True(WaitUntil(Function() controller.GetBases(True).Count = 2))
+            Assert.True(WaitUntil(Function() controller.GetBases(True).Where(Function(b) Not b.Licensed).Select(Function(b) b.SerialNumber).OrderBy(Function(s) s).SequenceEqual({"5A0102", "5A0999"})))
+            controller.OpenPolling()
+            Threading.Thread.Sleep(600)
+            controller.ClosePolling()
+            Assert.Empty(controller.ResponseList)
+        Finally
+            controller.DisconnectAllBases()
+            [Stop](standIns.Concat(links).ToArray())
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ConnectAllProVoteBases_and_ConnectAllBases_when_asked_probe_every_serial_port_and_connect_the_base()
         ' Serial port names on this machine start with /dev/tty; the base's holds "com" too.
         Const probedPort As String = "/dev/ttyUSBcom9"
