@@ -2797,6 +2797,9 @@ Public Class BaseController
             End If
             _lastResponseIndex = _responseList.Count
             rtnResponseList.AddRange(_responseList.GetRange(startIndex, _lastResponseIndex - startIndex))
+            If OnlyMostRecentPerKeypad Then
+                rtnResponseList = GetRecentResponseListPerKeyPad(rtnResponseList)
+            End If
             ' This also moves the marker used by GetResponsesAfterMarker and WriteXMLAfterMarker
             ' to the end of the list.
             _resposeListMarker = _lastResponseIndex
@@ -2888,6 +2891,7 @@ Public Class BaseController
         _pollQuestionDictionary.Clear()
         _lastResponseMarkerIndex = 0
         _lastResponseIndex = 0
+        _currentPollMarker = 0
         ' Runs after _lastResponseMarkerIndex is zeroed, so the after-marker position also returns
         ' to 0.
         SetResponseMarker()

@@ -129,7 +129,8 @@ Friend NotInheritable Class XMLManager
             strParentChildXML.Append("<KeypadSerial>" + voteObj.KeypadSerial + "</KeypadSerial>" + Environment.NewLine)
 
             ' The element name is written as ReponseValue, so changing it changes the file format.
-            strParentChildXML.Append("<ReponseValue>" + voteObj.ResponseValue + "</ReponseValue>" + Environment.NewLine)
+            ' The value is escaped, so an ampersand or angle bracket in it keeps the file well formed.
+            strParentChildXML.Append("<ReponseValue>" + Security.SecurityElement.Escape(voteObj.ResponseValue) + "</ReponseValue>" + Environment.NewLine)
 
             strParentChildXML.Append("<Timestamp>" & voteObj.Timestamp & "</Timestamp>" + Environment.NewLine)
 

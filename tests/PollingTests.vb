@@ -107,11 +107,16 @@ Public Class PollingTests
         controller.ClearAllResponses()
         Assert.Empty(controller.GetAllResponses(False))
         Assert.Throws(Of MelreTorPollID)(Sub() controller.OpenPolling(firstPoll))
+        Assert.Empty(controller.GetResponses(False, True))
+        controller.OpenPolling()
+        Assert.True(WaitUntil(Function() controller.ResponseList.Count = 3))
+        Assert.Equal("B", controller.GetResponses(True, True).Single(Function(r) r.KeypadID = 12).ResponseValue)
+        controller.ClosePolling()
     End Sub
 
     <Fact>
     Public Sub The_XML_writers_write_all_polls_one_poll_or_what_follows_the_marker()
-        Dim controller As BaseController = MyVoteController()
+        Dim controller As BaseController = MyVoteController("1:12:A,1:13:B,3:7:C&D")
         Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
         Dim file As String = Path.Combine(folder, "responses.xml")
         Assert.Equal(-1, controller.CanWriteXML())
@@ -136,7 +141,7 @@ Public Class PollingTests
         Assert.Equal(New Dictionary(Of String, Integer) From {{firstPoll, 3}}, sessions())
         Assert.Equal(0, controller.WriteXMLAfterMarker(file, False))
         Assert.Equal(New Dictionary(Of String, Integer) From {{secondPoll, 3}}, sessions())
-        Assert.Equal("C", XDocument.Load(file).Descendants("Response").Single(Function(r) r.Element("KeypadID").Value = "7").Element("ReponseValue").Value)
+        Assert.Equal("C&D", XDocument.Load(file).Descendants("Response").Single(Function(r) r.Element("KeypadID").Value = "7").Element("ReponseValue").Value)
         Directory.Delete(folder, True)
     End Sub
 
