@@ -513,6 +513,7 @@ Public Class BaseController
             Else
                 'This path will only be used for hot plug and play, so go ahead and call the RequestBaseInformation method.
                 RequestBaseInformation(IPAddress)
+                Return True
             End If
         Catch ex As Exception
             Logging.Log(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name, " - Exception: " & ex.Message, "Details: " & ex.StackTrace, Enums.LogType.Errors)
@@ -1588,11 +1589,13 @@ Public Class BaseController
 
                 ' The first argument counts licensed bases; the second counts every base that
                 ' reported a serial number, licensed or not.
-                For Each currentBaseItem In _baseList
-                    If currentBaseItem.Licensed Then
-                        numberOfEnabledBases += 1
-                    End If
-                Next
+                SyncLock _baseList
+                    For Each currentBaseItem In _baseList
+                        If currentBaseItem.Licensed Then
+                            numberOfEnabledBases += 1
+                        End If
+                    Next
+                End SyncLock
                 RaiseEvent HardwareInitializationComplete(numberOfEnabledBases, _baseList.Count)
                 ' Kill the thread since we have finished. 
                 If Not hardwareInitaializationThread Is Nothing Then
@@ -1662,7 +1665,11 @@ Public Class BaseController
 
             ' The timeout thread starts first but only reads the flags after sleeping the full 15
             ' seconds, so setting _raiseHardwareInitialzationComplete a few lines later is in
-            ' time.
+            ' time. A timeout thread left from an earlier call is stopped first, so that it cannot
+            ' complete this cycle early.
+            If hardwareInitaializationThread IsNot Nothing AndAlso hardwareInitaializationThread.IsAlive Then
+                hardwareInitaializationThread.Abort()
+            End If
             hardwareInitaializationThread = New System.Threading.Thread(AddressOf hardwareInitaializationThreadSub)
             hardwareInitaializationThread.IsBackground = True
             hardwareInitaializationThread.Start()
@@ -1808,14 +1815,20 @@ Public Class BaseController
             ' portName and isDetectedBasePVC are Shared, so probes from different BaseController
             ' instances affect each other and must not overlap.
             portName = strProvotePort
-            objSerialPortManager.Connect()
-            ' SendMessage writes through objSerialPortManager, which must have been created and
-            ' connected just above.
-            SendMessage(Enums.MessageTypeCodes.RequestBaseInformation)
-            ' The probe blocks for one second per port, so N serial ports add about N seconds to
-            ' this call.
-            Threading.Thread.Sleep(1000)
-            objSerialPortManager.Disconnect()
+            ' A port that can't be opened or written is logged and closed, and the scan goes on.
+            Try
+                objSerialPortManager.Connect()
+                ' SendMessage writes through objSerialPortManager, which must have been created and
+                ' connected just above.
+                SendMessage(Enums.MessageTypeCodes.RequestBaseInformation)
+                ' The probe blocks for one second per port, so N serial ports add about N seconds
+                ' to this call.
+                Threading.Thread.Sleep(1000)
+            Catch ex As Exception
+                Logging.Log(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name, " - " & strProvotePort & " - Exception: " & ex.Message, "Details: " & ex.StackTrace, Enums.LogType.Errors)
+            Finally
+                objSerialPortManager.Disconnect()
+            End Try
 
             ' The port is connected only if isDetectedBasePVC is still truthy after the wait. This
             ' class only ever sets it back to True, right after the check, so each port starts

@@ -99,7 +99,7 @@ Friend NotInheritable Class Logging
         If Config.LogDirectoryPath.ToLower.StartsWith("file:\") Then
             ' The stripped path is written back to Config, so later calls see it without the
             ' prefix.
-            Config.LogDirectoryPath = Config.LogDirectoryPath.Replace("file:\", "")
+            Config.LogDirectoryPath = Config.LogDirectoryPath.Substring("file:\".Length)
         End If
         Logging.logDirPath = Config.LogDirectoryPath & "\MelreTorLog"
 

@@ -149,8 +149,11 @@ Public Class SerialBaseTests
 
     <Fact>
     Public Sub ConnectAllProVoteBases_and_ConnectAllBases_when_asked_probe_every_serial_port_and_connect_the_base()
-        ' Serial port names on this machine start with /dev/tty; the base's holds "com" too.
+        ' Serial port names on this machine start with /dev/tty; the base's holds "com" too. A
+        ' listed port that can't be opened is passed over.
         Const probedPort As String = "/dev/ttyUSBcom9"
+        Const deadPort As String = "/dev/ttyUSBcom8"
+        Process.Start("ln", "-sf /nonexistent " & deadPort).WaitForExit()
         Dim askFile As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Dorravo", "ProvoteClicked.txt")
         Dim link As Process = StartSerialLink(probedPort, Device)
         Dim standIn As Process = StartBase(Device & " 4 2 1.3 5A0102 1")
@@ -169,6 +172,7 @@ Public Class SerialBaseTests
             Assert.True(WaitUntil(baseConnected))
         Finally
             If IO.File.Exists(askFile) Then IO.File.Delete(askFile)
+            IO.File.Delete(deadPort)
             controller.DisconnectAllBases()
             [Stop](standIn, link)
         End Try
