@@ -64,8 +64,8 @@ Friend Class EthernetPortManager
 #Region " Receive data "
     Public Sub ParseMessage(ByVal stream As System.Net.Sockets.NetworkStream, ByVal bytesTotal As Long)
 
-        ' incomingBytes holds exactly the bytesTotal bytes read and is copied from ParsingLast + 1,
-        ' so the minus 1 keeps the last write at or below the top index. With ParsingLast 0:
+        ' incomingBytes holds at most bytesTotal bytes and is copied from ParsingLast + 1, so the
+        ' minus 1 keeps the last write at or below the top index. With ParsingLast 0:
         ' 100000 asked, written to 1..100000.
         Dim available As Long = ParsingBuffer.Length - ParsingLast - 1
         If bytesTotal > available Then bytesTotal = available
@@ -75,7 +75,8 @@ Friend Class EthernetPortManager
 
         If objParsingState = Enums.ParsingState.IDLE Then
             objParsingState = Enums.ParsingState.IDLE
-            stream.Read(incomingBytes, 0, bytesTotal)
+            ' A read may return fewer bytes than asked for; only those are parsed.
+            ReDim Preserve incomingBytes(stream.Read(incomingBytes, 0, bytesTotal) - 1)
             SyncLock ParsingBuffer
                 If incomingBytes.Length > 0 Then
                     incomingBytes.CopyTo(ParsingBuffer, ParsingLast + 1)
@@ -198,7 +199,7 @@ Friend Class EthernetPortManager
             Case 9
                 tempBitmask = 6 '0000 0110
             Case 10
-                tempBitmask = 2 '0000 0010
+                tempBitmask = 4 '0000 0100
             Case Else
                 tempBitmask = 7 '0000 0111
         End Select
@@ -276,7 +277,7 @@ Friend Class EthernetPortManager
                             End SyncLock
                         Next
                         ParsingFirst = 1
-                        ParsingLast = index
+                        ParsingLast = index - 1
                         ParsingCurrent = ParsingLast + 1
                         bolLoopDone = True
                     End If

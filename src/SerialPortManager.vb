@@ -45,8 +45,8 @@ Friend Class SerialPortManager
     Private objPayload As Payload
 
     ''' <summary>
-    ''' Holds the flag value saved by RequestBaseInformation until the base-properties reply
-    ''' restores it.
+    ''' Holds the flag value that the base-properties reply restores: the one saved by
+    ''' RequestBaseInformation, or the one a poll set by opening or closing since.
     ''' </summary>
     Private tempGRaiseVoteEventsFlag = True
 
@@ -81,16 +81,17 @@ Friend Class SerialPortManager
                 If gRaiseVoteEventsFlag Then
                     parsingQueue.AddLast(inputStream)
                 End If
+                ' A new parser thread is created only when none exists or the last one has ended,
+                ' since a finished thread cannot be restarted. This runs under the queue's lock, as
+                ' the parser's check for an empty queue does, so a chunk is never left unparsed.
+                If (tParseMessage Is Nothing OrElse tParseMessage.ThreadState = Threading.ThreadState.Stopped OrElse tParseMessage.ThreadState = Threading.ThreadState.Aborted OrElse tParseMessage.ThreadState = Threading.ThreadState.AbortRequested) Then
+                    tParseMessage = New Thread(New ThreadStart(AddressOf ThreadProcessBuffer))
+                    tParseMessage.Start()
+                End If
+                If tParseMessage.ThreadState <> Threading.ThreadState.Running AndAlso tParseMessage.ThreadState <> Threading.ThreadState.WaitSleepJoin AndAlso tParseMessage.ThreadState <> Threading.ThreadState.Stopped Then
+                    tParseMessage.Start()
+                End If
             End SyncLock
-            ' A new parser thread is created only when none exists or the last one has ended,
-            ' since a finished thread cannot be restarted.
-            If (tParseMessage Is Nothing OrElse tParseMessage.ThreadState = Threading.ThreadState.Stopped OrElse tParseMessage.ThreadState = Threading.ThreadState.Aborted OrElse tParseMessage.ThreadState = Threading.ThreadState.AbortRequested) Then
-                tParseMessage = New Thread(New ThreadStart(AddressOf ThreadProcessBuffer))
-                tParseMessage.Start()
-            End If
-            If tParseMessage.ThreadState <> Threading.ThreadState.Running AndAlso tParseMessage.ThreadState <> Threading.ThreadState.WaitSleepJoin AndAlso tParseMessage.ThreadState <> Threading.ThreadState.Stopped Then
-                tParseMessage.Start()
-            End If
         End If
     End Sub
 
@@ -212,13 +213,17 @@ Friend Class SerialPortManager
                 SyncLock parsingQueue
                     totalMessages = parsingQueue.Count
                     If totalMessages = 0 Then
+                        ' AddToList starts a new thread for the next chunk.
+                        tParseMessage = Nothing
                         Exit Do
                     End If
                 End SyncLock
-                ' When polling is closed, queued chunks are discarded instead of parsed.
+                ' When polling is closed, queued chunks are discarded instead of parsed, and so is a
+                ' partial message in the parse buffer.
                 If Not gRaiseVoteEventsFlag Then
                     SyncLock parsingQueue
                         parsingQueue.Clear()
+                        ResetBase()
                         Exit Do
                     End SyncLock
                 End If
@@ -260,9 +265,9 @@ Friend Class SerialPortManager
                 End Try
             Loop
         Catch ex As Exception
+            ' The exception ends this thread, which runs in the background, so it is logged and not
+            ' rethrown; AddToList starts a new thread for the next chunk.
             Logging.Log(MethodBase.GetCurrentMethod().DeclaringType.Name + "." + MethodBase.GetCurrentMethod().Name, " - Exception: " + ex.Message, "Details: " + ex.StackTrace, Enums.LogType.Errors)
-            ' The exception is logged before it is rethrown, because it ends this thread.
-            Throw ex
         End Try
     End Sub
     ''' <summary>
@@ -364,7 +369,8 @@ Friend Class SerialPortManager
                     End SyncLock
                 Next
                 ParsingFirst = 1
-                ParsingLast = vote
+                ' The For leaves vote one past the last index copied.
+                ParsingLast = vote - 1
                 ParsingCurrent = ParsingLast + 1
                 isMoveNextWindow = True
             End If
@@ -490,6 +496,8 @@ Friend Class SerialPortManager
         ' only.
         _invalidVotes = 0
         Me.gRaiseVoteEventsFlag = bRaiseVoteEventsFlag
+        ' A base-properties reply that arrives later restores the flag of the poll as it is now.
+        tempGRaiseVoteEventsFlag = bRaiseVoteEventsFlag
     End Sub
 
     ''' <summary>
@@ -558,13 +566,13 @@ Friend Class SerialPortManager
         End Select
 
         objPayload(Enums.PayloadByte.SessionKeypadOptions_KeypadMaskA) = CByte(tempBitmask)
-        ' Mask B is 6 for 9 answers, 2 for 10 and 7 otherwise. Any count outside 1 to 10,
+        ' Mask B is 6 for 9 answers, 4 for 10 and 7 otherwise. Any count outside 1 to 10,
         ' including 0, gives the same masks as 8: A is 0 and B is 7.
         Select Case maxValidAnswerNumber
             Case 9
                 tempBitmask = 6
             Case 10
-                tempBitmask = 2
+                tempBitmask = 4
             Case Else
                 tempBitmask = 7
         End Select
