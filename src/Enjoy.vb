@@ -117,18 +117,18 @@ Class Enjoy
         End Get
     End Property
 
-    Public Property BaseID() As Integer
+    Public Property BaseID() As String
         Get
-            Return CInt(_baseID)
+            Return _baseID
         End Get
-        Set(ByVal value As Integer)
-            _baseID = CStr(value)
+        Set(ByVal value As String)
+            _baseID = value
         End Set
     End Property
 
-    ReadOnly Property BaseIP() As Long
+    ReadOnly Property BaseIP() As String
         Get
-            Return CLng(_baseIP)
+            Return _baseIP
         End Get
     End Property
 
@@ -154,6 +154,7 @@ Class Enjoy
                         SetEnjoyDeviceInfo(itm.DeviceInstanceID, 0, 1, 1, 0, baseSerial)
                     End If
                 Next
+                ConnectAll = True
             End If
 
         Catch ex As Exception
@@ -575,6 +576,8 @@ Class Enjoy
                 Config.SessionID = slideIndex
                 StartQuestionType(maxValidAnswerNumber)
                 _isPollingOpened = True
+                ' Cleared before the polling thread starts, so a close that comes first stops it.
+                apiBaseConnection.isPollingStopped = False
                 trd = New System.Threading.Thread(AddressOf threadTaskLocal)
                 trd.IsBackground = True
                 trd.SetApartmentState(Threading.ApartmentState.STA)
@@ -587,9 +590,8 @@ Class Enjoy
     End Sub
 
     Public Sub threadTaskLocal()
-        ' The flag is cleared on the polling thread just before ThreadTask runs.
+        ' SendOpenPollingMessageToBase clears isPollingStopped before starting this thread, and
         ' SendClosePollingMessageToBase sets it back to True.
-        apiBaseConnection.isPollingStopped = False
         apiBaseConnection.ThreadTask()
     End Sub
     ' This is used to set the base information. I added this part here just because the devices which are not from eInstruments have also similar method. For eInstruments devices, this part is called from the response itself.
@@ -985,8 +987,8 @@ Class Enjoy
             pubListConnectedEnjoyDevices.Add(dbVict)
             ' A newly plugged base is enabled at once, so its votes are accepted without a further
             ' Enable call.
-            enabledIDList.Add(e.DeviceInstanceID)
-            connectedIDList.Add(e.DeviceInstanceID)
+            If Not enabledIDList.Contains(e.DeviceInstanceID) Then enabledIDList.Add(e.DeviceInstanceID)
+            If Not connectedIDList.Contains(e.DeviceInstanceID) Then connectedIDList.Add(e.DeviceInstanceID)
 
             ' A plugged base is always treated as rf219, whatever type earlier calls set.
             _deviceType = "rf219"
@@ -1020,6 +1022,8 @@ Class Enjoy
             myThread.Start(e.DeviceInstanceID)
 
             myThread.Join()
+            ' The result is not read here, and a later connect must not take it for its own.
+            connectLocalReturnVal = False
 
             ' The serial number is read after the connect thread has finished, then announced
             ' through OnBaseProperties.
@@ -1186,7 +1190,7 @@ Class Enjoy
     End Function
 
     Public Function ReadDeviceSerialNumber(ByVal port As String, ByRef serialNumber As String, ByVal isDefault As Boolean) As Boolean
-        apiBaseConnection.ReadDeviceSerialNumber(port, serialNumber, isDefault)
+        ReadDeviceSerialNumber = apiBaseConnection.ReadDeviceSerialNumber(port, serialNumber, isDefault)
     End Function
 
     Public Function SetKeypadID(ByVal portAddress As String, ByVal keypadID As Integer) As Integer

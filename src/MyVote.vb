@@ -84,9 +84,9 @@ Partial Friend Class MyVote
         End Set
     End Property
 
-    Public ReadOnly Property BaseIP() As Long
+    Public ReadOnly Property BaseIP() As String
         Get
-            Return CLng(_baseIP)
+            Return _baseIP
         End Get
     End Property
 
@@ -1047,6 +1047,7 @@ Partial Friend Class MyVote
         choices.OptionsMode = optionMode
         choices.OptionalN = optionalN
         choices.StartMode = startMode
+        choices.SecrecyMode = secracyMode
 
         _isQuestionTypeSet = True
 

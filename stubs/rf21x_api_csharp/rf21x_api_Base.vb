@@ -108,12 +108,15 @@ Public Class rf21x_api_Base
     End Sub
 
     ''' <summary>
-    ''' Gives the serial number last written, or with isDefault the one the base came with.
+    ''' Gives the serial number last written, or with isDefault the one the base came with; False
+    ''' when there is no such base.
     ''' </summary>
-    Public Sub ReadDeviceSerialNumber(ByVal port As String, ByRef serialNumber As String, ByVal isDefault As Boolean)
+    Public Function ReadDeviceSerialNumber(ByVal port As String, ByRef serialNumber As String, ByVal isDefault As Boolean) As Boolean
         Dim simulatedBase As SimulatedBase = Find(port)
-        If simulatedBase IsNot Nothing Then serialNumber = If(isDefault, simulatedBase.HidSerial, simulatedBase.DeviceSerial)
-    End Sub
+        If simulatedBase Is Nothing Then Return False
+        serialNumber = If(isDefault, simulatedBase.HidSerial, simulatedBase.DeviceSerial)
+        Return True
+    End Function
 
     Public Function WriteDeviceSerialNumber(ByVal port As String, ByRef serialNumber As String) As Boolean
         Dim simulatedBase As SimulatedBase = Find(port)
