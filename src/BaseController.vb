@@ -116,7 +116,7 @@ Public Class BaseController
     ''' The serial probe objects are replaced for every port in ConnectAllProVoteBases. When it
     ''' finishes, they refer to the last port probed.
     ''' </summary>
-    Dim objSerialPortManager As SerialPortComm
+    Dim objSerialPortComm As SerialPortComm
     Dim objSerialPort As New SerialPort()
     Private objdto As New DTOSerialBaseProperties
 
@@ -1810,15 +1810,15 @@ Public Class BaseController
 
             'Creation of object is moved inside the loop from the defination part. Without it the process was not working.
             objPortManager = New SerialPortManager(objdto)
-            objSerialPortManager = New SerialPortComm(objdto, objPortManager)
+            objSerialPortComm = New SerialPortComm(objdto, objPortManager)
 
             ' portName and isDetectedBasePVC are Shared, so probes from different BaseController
             ' instances affect each other and must not overlap.
             portName = strProvotePort
             ' A port that can't be opened or written is logged and closed, and the scan goes on.
             Try
-                objSerialPortManager.Connect()
-                ' SendMessage writes through objSerialPortManager, which must have been created and
+                objSerialPortComm.Connect()
+                ' SendMessage writes through objSerialPortComm, which must have been created and
                 ' connected just above.
                 SendMessage(Enums.MessageTypeCodes.RequestBaseInformation)
                 ' The probe blocks for one second per port, so N serial ports add about N seconds
@@ -1827,7 +1827,7 @@ Public Class BaseController
             Catch ex As Exception
                 Logging.Log(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name, " - " & strProvotePort & " - Exception: " & ex.Message, "Details: " & ex.StackTrace, Enums.LogType.Errors)
             Finally
-                objSerialPortManager.Disconnect()
+                objSerialPortComm.Disconnect()
             End Try
 
             ' The port is connected only if isDetectedBasePVC is still truthy after the wait. This
@@ -3304,9 +3304,9 @@ Public Class BaseController
         pPayload.MessageTypeCode = messageType
         Dim pToSend() As Byte = pPayload.FormatForSending
 
-        ' objSerialPortManager is only created in ConnectAllProVoteBases, so calling this before
+        ' objSerialPortComm is only created in ConnectAllProVoteBases, so calling this before
         ' any probe throws NullReferenceException.
-        objSerialPortManager.Write(pToSend)
+        objSerialPortComm.Write(pToSend)
         BaseController.isPVCConnectCalled = True 'Added to filter the PVC connect function call from Enjoy connect function.
     End Sub
 End Class

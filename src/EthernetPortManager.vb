@@ -16,7 +16,7 @@ Friend Class EthernetPortManager
 
     Private objParsingState As Enums.ParsingState
 
-    Private objEthernetPortManager As EthernetComm
+    Private objEthernetComm As EthernetComm
 
     ''' <summary>
     ''' Indices 0 to 100000. Index 0 is never filled; data runs from 1 to ParsingLast. ParsingFirst
@@ -50,7 +50,7 @@ Friend Class EthernetPortManager
 #Region " Constructor "
     Public Sub New(ByVal objDTOBaseProps As DTOEthernetBaseProperties)
 
-        objEthernetPortManager = New EthernetComm(Me, objDTOBaseProps.IPAddress, objDTOBaseProps.PortNumber, objDTOBaseProps.Interval)
+        objEthernetComm = New EthernetComm(Me, objDTOBaseProps.IPAddress, objDTOBaseProps.PortNumber, objDTOBaseProps.Interval)
         objPayload = New Payload
 
         ' First = Current = 1 with Last = 0 means the buffer is empty.
@@ -92,7 +92,7 @@ Friend Class EthernetPortManager
 
 #Region " Connect to Base "
     Public Sub Connect()
-        objEthernetPortManager.Connect()
+        objEthernetComm.Connect()
         ' Sends straight after connecting, using whatever payload bytes are already held.
         SendMessage(Enums.MessageTypeCodes.RequestBaseInformation)
 
@@ -101,7 +101,7 @@ Friend Class EthernetPortManager
 
 #Region " DisConnect from Base "
     Public Sub DisConnect()
-        objEthernetPortManager.Disconnect()
+        objEthernetComm.Disconnect()
     End Sub
 #End Region
 
@@ -151,7 +151,7 @@ Friend Class EthernetPortManager
 #End Region
 
     Public Sub SendClosePollingMessage()
-        objEthernetPortManager.SendClosePollingMessageToBase()
+        objEthernetComm.SendClosePollingMessageToBase()
         ' The invalid-vote count restarts at zero with each closed poll.
         _invalidVotes = 0
     End Sub
@@ -388,7 +388,7 @@ Friend Class EthernetPortManager
         objPayload.MessageTypeCode = messageType
 
         message = objPayload.FormatForSending
-        objEthernetPortManager.Write(message)
+        objEthernetComm.Write(message)
 
     End Sub
 #End Region

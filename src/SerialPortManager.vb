@@ -10,7 +10,7 @@ Imports System.Reflection
 Friend Class SerialPortManager
 
     'Creating Instance of SerialPortComm class which is used to Connect,Write, Close and set Base Properties
-    Private objSerialPortManager As SerialPortComm
+    Private objSerialPortComm As SerialPortComm
     Private tParseMessage As Thread
     Private parsingQueue As LinkedList(Of Byte())
 
@@ -54,7 +54,7 @@ Friend Class SerialPortManager
 
         'Creating SerialPortComm Object
 
-        objSerialPortManager = New SerialPortComm(objDTOBaseProps, Me)
+        objSerialPortComm = New SerialPortComm(objDTOBaseProps, Me)
         parsingQueue = New LinkedList(Of Byte())()
         'Creating new instance of Payload class
 
@@ -102,7 +102,7 @@ Friend Class SerialPortManager
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub Connect()
-        objSerialPortManager.Connect()
+        objSerialPortComm.Connect()
         ' The reply is BasePropertiesAndDefaultOperation and is raised through OnBaseProperties.
         ' Unlike RequestBaseInformation, this path neither saves nor forces the vote-events flag.
         SendMessage(Enums.MessageTypeCodes.RequestBaseInformation)
@@ -114,7 +114,7 @@ Friend Class SerialPortManager
     ''' <remarks></remarks>
     Public Sub DisConnect()
 
-        objSerialPortManager.Disconnect()
+        objSerialPortComm.Disconnect()
 
     End Sub
 
@@ -515,7 +515,7 @@ Friend Class SerialPortManager
     Public Sub SendClosePollingMessage()
         ' Serial input is discarded before the flag goes off. The flag then makes AddToList drop
         ' new chunks, and the parser clears its queue and resets its buffer.
-        objSerialPortManager.DiscardInBuffer()
+        objSerialPortComm.DiscardInBuffer()
 
         RaiseVoteReceivedEvents(False)
     End Sub
@@ -610,7 +610,7 @@ Friend Class SerialPortManager
         ' message type is set here.
         objPayload.MessageTypeCode = messageType
         Dim inputStream() As Byte = objPayload.FormatForSending()
-        objSerialPortManager.Write(inputStream)
+        objSerialPortComm.Write(inputStream)
 
     End Sub
 
