@@ -14,7 +14,7 @@ Public Class BaseController
     'This Thread really serves as a timeout object.  We sleep this thread for the timeOut duration.  
     'If we are still connected Base initialized we fire OnBaseInitializationComplete event then abort this thread.
     'If For some reason this thread is allowed to timeout it simply exists quietly.  We shouldn't run into that issue, but it has potential.
-    Private hardwareInitaializationThread As System.Threading.Thread
+    Private hardwareInitializationThread As System.Threading.Thread
 
     'Constants for Base Keys used in our base dictionary.
     Private Const MYVOTE_KEY As String = "MyVoteKey"
@@ -26,7 +26,7 @@ Public Class BaseController
     Private Const ENJOY_KEY As String = "EnjoyKey"
 
     'Constant to represent how long we wait before assuming the Base initializtion is complete.
-    Private Const _hardwareInitaializationTimeOut As Integer = 15000
+    Private Const _hardwareInitializationTimeOut As Integer = 15000
 
     'Base Objects
     Private myVoteBaseObj As MyVote
@@ -64,18 +64,18 @@ Public Class BaseController
     Private _enjoyVoteBaseConnected As Integer = 0
 
     'We use these flags to decude if the base intialzition is complete and can fire OnHardwareInitialzationComplete() event.
-    Private _myVoteIntialzationComplete As Boolean = False
+    Private _myVoteInitializationComplete As Boolean = False
     ''' <summary>
     ''' All three flags must be True at once for HardwareInitializationComplete to fire, and
     ''' HardwareInitializationCompleteCheckSub resets them afterwards.
     ''' </summary>
-    Private _proVoteIntialzationComplete As Boolean = False
-    Private _enjoyVoteIntialzationComplete As Boolean = False
+    Private _proVoteInitializationComplete As Boolean = False
+    Private _enjoyVoteInitializationComplete As Boolean = False
     ''' <summary>
     ''' True only between ConnectAllBases and the completion event; outside that window, base
     ''' reports are not counted.
     ''' </summary>
-    Private _raiseHardwareInitialzationComplete As Boolean = False
+    Private _raiseHardwareInitializationComplete As Boolean = False
 
     'This list stores all the response received from various Bases / Ports.  
     'It is filled by calling Port_OnKeypadResponse within this class.  
@@ -84,7 +84,7 @@ Public Class BaseController
     ''' The position in _responseList from which GetResponsesAfterMarker reads. It is moved by
     ''' SetResponseMarker and by GetResponses with SetMarker True.
     ''' </summary>
-    Private _resposeListMarker As Integer = 0
+    Private _responseListMarker As Integer = 0
 
     'This dictionary maps poll id to one or more marker(s)
     'as for one polling session there could be multiple modifications.
@@ -344,7 +344,7 @@ Public Class BaseController
 
             ' RemoveEnjoyObjectEventHandlers above also releases the child objects, so every call
             ' here ends with them recreated.
-            enjoyBaseObj.InstializeChildObjects()
+            enjoyBaseObj.InitializeChildObjects()
         Catch ex As Exception
             Logging.Log(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name, " - Exception: " & ex.Message, "Details: " & ex.StackTrace, Enums.LogType.Errors)
         Finally
@@ -1326,7 +1326,7 @@ Public Class BaseController
             End If
 
             'Intialiazation code when we are ready to check if we are ready to fire our initialization complete event.
-            If _raiseHardwareInitialzationComplete Then
+            If _raiseHardwareInitializationComplete Then
                 ' Counting only happens during a ConnectAllBases cycle, and unlicensed bases are
                 ' counted too. Each family completes when its counter reaches the number expected.
                 ' For MyVote that number arrives with each event in PollingMode, for ProVote it is
@@ -1337,7 +1337,7 @@ Public Class BaseController
                     'initialization is only complete if you have accounted for all BaseID's and still had time remaining on the initialization timeout object.
                     If _myVoteBaseCounter = myVoteBaseConnected Then
                         'Set the MyVote Intialization Complete Flag to True
-                        _myVoteIntialzationComplete = True
+                        _myVoteInitializationComplete = True
 
                         HardwareInitializationCompleteCheckSub()
                     End If
@@ -1347,7 +1347,7 @@ Public Class BaseController
                     ' only when every port has reported; otherwise the timeout completes it.
                     If _proVoteBaseCounter = _proVoteBaseConnected Then
                         'Set the ProVote Intialization Complete Flag to True
-                        _proVoteIntialzationComplete = True
+                        _proVoteInitializationComplete = True
 
                         HardwareInitializationCompleteCheckSub()
                     End If
@@ -1357,7 +1357,7 @@ Public Class BaseController
 
                     If _enjoyVoteBaseCounter = _enjoyVoteBaseConnected Then
                         'Set the Enjoy Intialization Complete Flag to True
-                        _enjoyVoteIntialzationComplete = True
+                        _enjoyVoteInitializationComplete = True
 
                         HardwareInitializationCompleteCheckSub()
                     End If
@@ -1528,14 +1528,14 @@ Public Class BaseController
     ''' This function will loop through every 1/10th of a second for the duration of our initialization timeout object.
     ''' If we get to the end without having hardware initialized we will force it here and fire our initialization complete event.
     ''' </summary>
-    Private Sub hardwareInitaializationThreadSub()
+    Private Sub hardwareInitializationThreadSub()
         ' ThreadAbortException is caught silently because Abort is how this thread normally ends
         ' when initialization completes early. On the timeout path, the check below runs on this
         ' thread itself, so its Abort lands here as well, after the event has been raised.
         Try
             Dim pThreadSleepInterval As Integer = 100
             ' 15000 / 100 gives 150 sleeps of 100 ms, about 15 seconds in all.
-            Dim r As Integer = _hardwareInitaializationTimeOut / pThreadSleepInterval
+            Dim r As Integer = _hardwareInitializationTimeOut / pThreadSleepInterval
             For a As Integer = 1 To r
                 System.Threading.Thread.Sleep(pThreadSleepInterval)
             Next
@@ -1543,15 +1543,15 @@ Public Class BaseController
             ' Reaching this point means the counters did not all match within the timeout. The
             ' three flags are forced so the completion event still fires, counting whatever bases
             ' have reported by then.
-            If _raiseHardwareInitialzationComplete = True Then
+            If _raiseHardwareInitializationComplete = True Then
                 If _myVoteBaseCounter < 1 Then
                     ' The enjoy object will not be instantiated until after we invoke the myvote connect all feature we cannot remove it before then.
                     InstantiateEnjoyObject()
                 End If
 
-                _myVoteIntialzationComplete = True
-                _proVoteIntialzationComplete = True
-                _enjoyVoteIntialzationComplete = True
+                _myVoteInitializationComplete = True
+                _proVoteInitializationComplete = True
+                _enjoyVoteInitializationComplete = True
 
                 'Raise the event after we reach our timeout interval.
                 HardwareInitializationCompleteCheckSub()
@@ -1564,16 +1564,16 @@ Public Class BaseController
     End Sub
 
     Private Sub HardwareInitializationCompleteCheckSub()
-        If _raiseHardwareInitialzationComplete = True Then
+        If _raiseHardwareInitializationComplete = True Then
             ' All three families must be complete. The flags and the MyVote and ProVote counters
             ' are reset first, so a base report arriving later finds
-            ' _raiseHardwareInitialzationComplete False and cannot raise the event a second time.
-            If _myVoteIntialzationComplete = True AndAlso _proVoteIntialzationComplete = True AndAlso _enjoyVoteIntialzationComplete = True Then
+            ' _raiseHardwareInitializationComplete False and cannot raise the event a second time.
+            If _myVoteInitializationComplete = True AndAlso _proVoteInitializationComplete = True AndAlso _enjoyVoteInitializationComplete = True Then
                 ' We have all the hardware initialization complete so we can disable these conditions so we do not unexpectedly reach them again.
-                _raiseHardwareInitialzationComplete = False
-                _myVoteIntialzationComplete = False
-                _proVoteIntialzationComplete = False
-                _enjoyVoteIntialzationComplete = False
+                _raiseHardwareInitializationComplete = False
+                _myVoteInitializationComplete = False
+                _proVoteInitializationComplete = False
+                _enjoyVoteInitializationComplete = False
 
 
                 ' _enjoyVoteBaseCounter is left as is. ConnectAllBases reads it after the Enjoy
@@ -1598,11 +1598,11 @@ Public Class BaseController
                 End SyncLock
                 RaiseEvent HardwareInitializationComplete(numberOfEnabledBases, _baseList.Count)
                 ' Kill the thread since we have finished. 
-                If Not hardwareInitaializationThread Is Nothing Then
+                If Not hardwareInitializationThread Is Nothing Then
                     ' Stops the timeout thread so it does not force a second completion after 15
                     ' seconds.
-                    If hardwareInitaializationThread.IsAlive Then
-                        hardwareInitaializationThread.Abort()
+                    If hardwareInitializationThread.IsAlive Then
+                        hardwareInitializationThread.Abort()
                     End If
 
                 End If
@@ -1664,15 +1664,15 @@ Public Class BaseController
             Logging.Log(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "." & System.Reflection.MethodBase.GetCurrentMethod().Name, " - start", String.Empty, Enums.LogType.Information)
 
             ' The timeout thread starts first but only reads the flags after sleeping the full 15
-            ' seconds, so setting _raiseHardwareInitialzationComplete a few lines later is in
+            ' seconds, so setting _raiseHardwareInitializationComplete a few lines later is in
             ' time. A timeout thread left from an earlier call is stopped first, so that it cannot
             ' complete this cycle early.
-            If hardwareInitaializationThread IsNot Nothing AndAlso hardwareInitaializationThread.IsAlive Then
-                hardwareInitaializationThread.Abort()
+            If hardwareInitializationThread IsNot Nothing AndAlso hardwareInitializationThread.IsAlive Then
+                hardwareInitializationThread.Abort()
             End If
-            hardwareInitaializationThread = New System.Threading.Thread(AddressOf hardwareInitaializationThreadSub)
-            hardwareInitaializationThread.IsBackground = True
-            hardwareInitaializationThread.Start()
+            hardwareInitializationThread = New System.Threading.Thread(AddressOf hardwareInitializationThreadSub)
+            hardwareInitializationThread.IsBackground = True
+            hardwareInitializationThread.Start()
 
             ' By removing the items from the baseList we introduce connection status bug. When we reconnect the bases they are not enabled for polling 
             ' The connected status is tracked via the baseList.IsConnected Flag on the base object
@@ -1680,10 +1680,10 @@ Public Class BaseController
             'by simply clearing the list we get a false indication of all bases as connected on a second call of this function.
             _baseList.Clear()
 
-            _raiseHardwareInitialzationComplete = True
-            _myVoteIntialzationComplete = False
-            _proVoteIntialzationComplete = False
-            _enjoyVoteIntialzationComplete = False
+            _raiseHardwareInitializationComplete = True
+            _myVoteInitializationComplete = False
+            _proVoteInitializationComplete = False
+            _enjoyVoteInitializationComplete = False
             _myVoteBaseCounter = 0
             _proVoteBaseCounter = 0
             _enjoyVoteBaseCounter = 0
@@ -1699,7 +1699,7 @@ Public Class BaseController
 
             'To prevent the code from going to CreateDTO and sending the request
             'for base info to all ProVote ports, connect to bases selectively or if no base is connected then 
-            'set the _proVoteIntialzationComplete to true. And move connect ProVote bases at the end of connect
+            'set the _proVoteInitializationComplete to true. And move connect ProVote bases at the end of connect
             'function for proper response.
             'GetAllSerialPorts - Get the Available Ports in the System
 
@@ -1724,7 +1724,7 @@ Public Class BaseController
                 End If
             Else
                 ' With no serial ports, there is nothing to wait for on the ProVote side.
-                _proVoteIntialzationComplete = True
+                _proVoteInitializationComplete = True
             End If
 
             Me.ConnectAllEnjoyBases()
@@ -2746,13 +2746,13 @@ Public Class BaseController
 
                     For Each vMarker As Marker In pollDictionaryEntry.Value
                         If _responseList.Count > vMarker.OffSet Then
-                            ' Each marker range is clipped to start at _resposeListMarker.
+                            ' Each marker range is clipped to start at _responseListMarker.
                             ' Example: a marker with OffSet 10 and Count 8 covers 10-17. With the
                             ' marker at 14, only 14-17 (4 items) are written; at 18 or later,
                             ' nothing is; at 10 or before, the whole range is.
-                            If _resposeListMarker > vMarker.OffSet Then
-                                If _resposeListMarker < vMarker.OffSet + vMarker.Count Then
-                                    vList.AddRange(_responseList.GetRange(_resposeListMarker, vMarker.OffSet + vMarker.Count - _resposeListMarker))
+                            If _responseListMarker > vMarker.OffSet Then
+                                If _responseListMarker < vMarker.OffSet + vMarker.Count Then
+                                    vList.AddRange(_responseList.GetRange(_responseListMarker, vMarker.OffSet + vMarker.Count - _responseListMarker))
                                 End If
                             Else
                                 vList.AddRange(_responseList.GetRange(vMarker.OffSet, vMarker.Count))
@@ -2815,7 +2815,7 @@ Public Class BaseController
             End If
             ' This also moves the marker used by GetResponsesAfterMarker and WriteXMLAfterMarker
             ' to the end of the list.
-            _resposeListMarker = _lastResponseIndex
+            _responseListMarker = _lastResponseIndex
             Return rtnResponseList
         End If
         Return GetResponsesAgainstPollID(OnlyMostRecentPerKeypad, _currentPollID)
@@ -2832,7 +2832,7 @@ Public Class BaseController
         ' A caller can therefore fetch, process, then acknowledge. Example: marker 4 and 9
         ' responses return indexes 4-8, and SetResponseMarker then sets the marker to 9.
         _lastResponseMarkerIndex = _responseList.Count
-        rtnResponseList = _responseList.GetRange(_resposeListMarker, _lastResponseMarkerIndex - _resposeListMarker)
+        rtnResponseList = _responseList.GetRange(_responseListMarker, _lastResponseMarkerIndex - _responseListMarker)
         If OnlyMostRecentPerKeypad Then
             rtnResponseList = GetRecentResponseListPerKeyPad(rtnResponseList)
         End If
@@ -2881,7 +2881,7 @@ Public Class BaseController
     Public Sub SetResponseMarker()
         ' Only the index recorded by the last GetResponsesAfterMarker call is used. Responses that
         ' arrived after that call stay after the marker.
-        _resposeListMarker = _lastResponseMarkerIndex
+        _responseListMarker = _lastResponseMarkerIndex
     End Sub
 
     Public Function GetAllResponses(ByVal OnlyMostRecentPerKeypad As Boolean) As List(Of Response)

@@ -47,7 +47,7 @@ Class Enjoy
     Private handlerAdded As Boolean = False
     Private trd As Threading.Thread
     Private messageTxt As String
-    Private messgaeKeyID As String
+    Private messageKeyID As String
 
     ' Question types Declaration and initialization
     Private previousQuestionType As Enums.QuestionType = Enums.QuestionType.None
@@ -743,7 +743,7 @@ Class Enjoy
         End Try
     End Sub
 
-    Sub SetQuestionTypeToMessage(ByVal startMode As Enums.StartMode, ByVal messageMaxLength As Integer, ByVal messgaeKeyID As String, ByVal messageTxt As String)
+    Sub SetQuestionTypeToMessage(ByVal startMode As Enums.StartMode, ByVal messageMaxLength As Integer, ByVal messageKeyID As String, ByVal messageTxt As String)
         Try
             If _baseConnected Then
                 ResetPreviousQuestionType(Enums.QuestionType.Message)
@@ -1063,7 +1063,7 @@ Class Enjoy
                     ' in OnBaseDisconnect. The base ID is always reported as 0.
                     apiBaseConnection.ReadDeviceSerialNumber(dbVict.DeviceInstanceID, srlNum, False)
 
-                    Dim myThread As New System.Threading.Thread(AddressOf disconnctLocal)
+                    Dim myThread As New System.Threading.Thread(AddressOf disconnectLocal)
                     myThread.IsBackground = True
                     myThread.SetApartmentState(System.Threading.ApartmentState.STA)
 
@@ -1096,7 +1096,7 @@ Class Enjoy
     ''' <summary>
     ''' data must be the base ID string to force-disconnect.
     ''' </summary>
-    Public Sub disconnctLocal(ByVal data As Object)
+    Public Sub disconnectLocal(ByVal data As Object)
         Try
             apiBaseConnection.DisconnectSingleBaseByForce(data.ToString())
         Catch ex As Exception
@@ -1165,7 +1165,7 @@ Class Enjoy
     ''' <summary>
     ''' Does nothing before the first Connect has created apiBaseConnection.
     ''' </summary>
-    Public Sub InstializeChildObjects()
+    Public Sub InitializeChildObjects()
         If Not apiBaseConnection Is Nothing Then
             ' Detach event in case there are previously attached events
             RemoveHandler apiBaseConnection.EnjoyConnectedEvent, AddressOf OnEnjoyDevicesConnected

@@ -116,7 +116,7 @@ Partial Friend Class MyVote
     Private rushAnswer As SunVote.RushAnswer
     Private message As SunVote.Message
     Private messageTxt As String
-    Private messgaeKeyID As String
+    Private messageKeyID As String
     Private previousQuestionType As Enums.QuestionType
     Private currentQuestionType As Enums.QuestionType
 #End Region
@@ -211,7 +211,7 @@ Partial Friend Class MyVote
                     returnNumber = rushAnswer.Start
 
                 Case Enums.QuestionType.Message
-                    returnNumber = message.Start(messgaeKeyID, messageTxt)
+                    returnNumber = message.Start(messageKeyID, messageTxt)
 
             End Select
 
@@ -1146,11 +1146,11 @@ Partial Friend Class MyVote
         End If
     End Sub
 
-    Public Sub SetQuestionTypeToMessage(ByVal startMode As Enums.StartMode, ByVal messgaeKeyID As String, ByVal messageTxt As String)
+    Public Sub SetQuestionTypeToMessage(ByVal startMode As Enums.StartMode, ByVal messageKeyID As String, ByVal messageTxt As String)
         If _baseConnected Then
 
             ResetPreviousQuestionType(Enums.QuestionType.Message)
-            Me.messgaeKeyID = messgaeKeyID
+            Me.messageKeyID = messageKeyID
             Me.messageTxt = messageTxt
 
             message = New SunVote.Message
