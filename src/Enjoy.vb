@@ -190,22 +190,22 @@ Class Enjoy
             End If
 
             ' To connect all base
-            enjoyDevicesCollection = GetConnectedUsbDrives()
+            enjoyDevicesCollection = GetConnectedEnjoyBases()
 
             Dim BaseConnected As Boolean = False
 
             Logging.Log(MethodBase.GetCurrentMethod().DeclaringType.Name + "." + MethodBase.GetCurrentMethod().Name, "Enjoy Base attached:  " & enjoyDevicesCollection.Count, "", Enums.LogType.Information)
 
-            Dim Path As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Dorravo"
-            Dim Tmp As String = System.IO.Path.Combine(Path, "EnjoyKeypadIDMinMaxRanges")
+            Dim DorravoDir As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Dorravo"
+            Dim rangeFilePath As String = System.IO.Path.Combine(DorravoDir, "EnjoyKeypadIDMinMaxRanges")
 
-            For Each appDisConnected As rf21x_api_csharp.EnjoyEventArgs In enjoyDevicesCollection
+            For Each enjoyDevice As rf21x_api_csharp.EnjoyEventArgs In enjoyDevicesCollection
 
-                Logging.Log(MethodBase.GetCurrentMethod().DeclaringType.Name + "." + MethodBase.GetCurrentMethod().Name, "Enjoy Base Found:  " & appDisConnected.DeviceInstanceID, "", Enums.LogType.Information)
+                Logging.Log(MethodBase.GetCurrentMethod().DeclaringType.Name + "." + MethodBase.GetCurrentMethod().Name, "Enjoy Base Found:  " & enjoyDevice.DeviceInstanceID, "", Enums.LogType.Information)
 
-                _port = appDisConnected.DeviceInstanceID
-                If File.Exists(Tmp) Then
-                    Using sr As New StreamReader(Tmp)
+                _port = enjoyDevice.DeviceInstanceID
+                If File.Exists(rangeFilePath) Then
+                    Using sr As New StreamReader(rangeFilePath)
                         While (Not sr.EndOfStream)
                             Dim str As String = sr.ReadLine()
                             Dim words() As String = str.Split(",")
@@ -239,18 +239,18 @@ Class Enjoy
                 If connectLocalReturnVal = True Then
                     connectLocalReturnVal = False
 
-                    Logging.Log(MethodBase.GetCurrentMethod().DeclaringType.Name + "." + MethodBase.GetCurrentMethod().Name, "Enjoy Base Connected:  " & appDisConnected.DeviceInstanceID, "", Enums.LogType.Information)
+                    Logging.Log(MethodBase.GetCurrentMethod().DeclaringType.Name + "." + MethodBase.GetCurrentMethod().Name, "Enjoy Base Connected:  " & enjoyDevice.DeviceInstanceID, "", Enums.LogType.Information)
 
                     _baseConnected = True
                     BaseStatus = Enums.BaseStatus.Connected
                     Connect = True
                     ' With several bases, _baseID ends up holding the ID of the last base that
                     ' connected.
-                    _baseID = appDisConnected.DeviceInstanceID
-                    connectedIDList.Add(appDisConnected.DeviceInstanceID) ' to keep track of all connected base id.
+                    _baseID = enjoyDevice.DeviceInstanceID
+                    connectedIDList.Add(enjoyDevice.DeviceInstanceID) ' to keep track of all connected base id.
                     BaseConnected = True
                 Else
-                    Logging.Log(MethodBase.GetCurrentMethod().DeclaringType.Name + "." + MethodBase.GetCurrentMethod().Name, " - unable to connect/Open Base:" & appDisConnected.DeviceInstanceID, String.Empty, Enums.LogType.Information)
+                    Logging.Log(MethodBase.GetCurrentMethod().DeclaringType.Name + "." + MethodBase.GetCurrentMethod().Name, " - unable to connect/Open Base:" & enjoyDevice.DeviceInstanceID, String.Empty, Enums.LogType.Information)
 
                 End If
             Next
@@ -301,15 +301,15 @@ Class Enjoy
                 ' Reconnecting the same port does not add a second entry to connectedIDList.
                 If Not (connectedIDList.Contains(portAddress)) Then connectedIDList.Add(portAddress)
                 AddToList()
-                Dim cE As New rf21x_api_csharp.EnjoyEventArgs
-                cE.DeviceInstanceID = portAddress
+                Dim enjoyDevice As New rf21x_api_csharp.EnjoyEventArgs
+                enjoyDevice.DeviceInstanceID = portAddress
 
                 ' AddEnjoyDevice returns True unless adding to the list throws, so the serial
                 ' number is read and announced for every successful connect.
-                If AddEnjoyDevice(cE) Then
+                If AddEnjoyDevice(enjoyDevice) Then
                     Dim baseSerial As String = String.Empty
-                    apiBaseConnection.ReadDeviceSerialNumber(cE.DeviceInstanceID, baseSerial, False)
-                    SetEnjoyDeviceInfo(cE.DeviceInstanceID, 0, 1, 1, 0, baseSerial)
+                    apiBaseConnection.ReadDeviceSerialNumber(enjoyDevice.DeviceInstanceID, baseSerial, False)
+                    SetEnjoyDeviceInfo(enjoyDevice.DeviceInstanceID, 0, 1, 1, 0, baseSerial)
 
                 End If
             End If
@@ -354,19 +354,19 @@ Class Enjoy
             _maxID = maxID
 
             ' START - Create and modify as well
-            Dim Path As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Dorravo"
+            Dim DorravoDir As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Dorravo"
 
             ' create the project directory to store xml settings
-            If Not Directory.Exists(Path) Then
-                Directory.CreateDirectory(Path)
+            If Not Directory.Exists(DorravoDir) Then
+                Directory.CreateDirectory(DorravoDir)
             End If
-            Dim Tmp As String = System.IO.Path.Combine(Path, "EnjoyKeypadIDMinMaxRanges")
+            Dim rangeFilePath As String = System.IO.Path.Combine(DorravoDir, "EnjoyKeypadIDMinMaxRanges")
             Dim str As String
             Dim words() As String
-            Dim CreationCharacteristic As New List(Of String)
+            Dim rangeLines As New List(Of String)
             Dim ToCreate As Boolean = True
-            If File.Exists(Tmp) Then
-                Using sr As New StreamReader(Tmp)
+            If File.Exists(rangeFilePath) Then
+                Using sr As New StreamReader(rangeFilePath)
                     While (Not sr.EndOfStream)
                         str = sr.ReadLine()
                         words = str.Split(",")
@@ -378,31 +378,29 @@ Class Enjoy
                             str = str.Replace(words(1), "MinID=" & minID)
                             str = str.Replace(words(2), "MaxID=" & maxID)
                         End If
-                        CreationCharacteristic.Add(str)
+                        rangeLines.Add(str)
                     End While
                     sr.Close()
                     If ToCreate Then
-                        Dim fileWriter As System.IO.StreamWriter = File.AppendText(Tmp)
+                        Dim fileWriter As System.IO.StreamWriter = File.AppendText(rangeFilePath)
                         fileWriter.WriteLine("EnjoyBaseHid=" & portAddress & ",MinID=" & minID & ",MaxID=" & maxID)
-                        System.IO.File.SetAttributes(Tmp, System.IO.FileAttributes.Hidden)
+                        System.IO.File.SetAttributes(rangeFilePath, System.IO.FileAttributes.Hidden)
                         fileWriter.Close()
                     Else
                         ' The file is deleted before it is rewritten because it carries the Hidden
                         ' attribute, and File.WriteAllLines opens with create mode, which .NET
                         ' refuses on a hidden file. Appending, as in the branch above, works on a
                         ' hidden file without deleting it.
-                        File.Delete(Tmp)
-                        System.IO.File.WriteAllLines(Tmp, CreationCharacteristic.ToArray)
-                        System.IO.File.SetAttributes(Tmp, System.IO.FileAttributes.Hidden)
+                        File.Delete(rangeFilePath)
+                        System.IO.File.WriteAllLines(rangeFilePath, rangeLines.ToArray)
+                        System.IO.File.SetAttributes(rangeFilePath, System.IO.FileAttributes.Hidden)
                     End If
                 End Using
             Else
-                Dim textToStore As System.IO.StreamWriter
-                textToStore = Nothing
-                textToStore = File.CreateText(Tmp)
+                Dim textToStore As System.IO.StreamWriter = File.CreateText(rangeFilePath)
                 textToStore.WriteLine("EnjoyBaseHid=" & portAddress & ",MinID=" & minID & ",MaxID=" & maxID)
                 textToStore.Close()
-                System.IO.File.SetAttributes(Tmp, System.IO.FileAttributes.Hidden)
+                System.IO.File.SetAttributes(rangeFilePath, System.IO.FileAttributes.Hidden)
             End If
             ' END - Create and modify as well
 
@@ -954,14 +952,14 @@ Class Enjoy
                 ' KeypadId is read as hexadecimal digits. For example, KeypadId 25 gives "25", and
                 ' parsing that in base 16 gives 37. A value with non-hex digits throws, and that
                 ' vote is dropped and logged.
-                Dim temKeypadID As Integer = Convert.ToInt32(Convert.ToString(e.KeypadId), 16)
+                Dim keypadSerial As Integer = Convert.ToInt32(Convert.ToString(e.KeypadId), 16)
 
                 ' Writes to _voteList lock on the list itself. Any other code that reads or clears
                 ' it while polling runs should lock the same object.
                 SyncLock _voteList
-                    _voteList.Add(Utility.CreateVote(e.Data, e.KeypadId, temKeypadID, 0))
+                    _voteList.Add(Utility.CreateVote(e.Data, e.KeypadId, keypadSerial, 0))
                 End SyncLock
-                RaiseEvent OnKeypadResponse(Config.SessionID, e.HIDSN, 0, 0, e.KeypadId, temKeypadID, e.KeyTime, 0, 0, 0, e.Data)
+                RaiseEvent OnKeypadResponse(Config.SessionID, e.HIDSN, 0, 0, e.KeypadId, keypadSerial, e.KeyTime, 0, 0, 0, e.Data)
             End If
         Catch ex As Exception
             Logging.Log(MethodBase.GetCurrentMethod().DeclaringType.Name + "." + MethodBase.GetCurrentMethod().Name, " - Exception: " & ex.Message, "Details: " & ex.StackTrace, Enums.LogType.Errors)
@@ -976,15 +974,15 @@ Class Enjoy
         Try
 
             ' To add the device to know device list again after un plugging and replag-in back. If the device was unplugged, it will be remove from the list. Adding it again here.
-            Dim dbVict As New rf21x_api_csharp.EnjoyEventArgs
+            Dim enjoyDevice As New rf21x_api_csharp.EnjoyEventArgs
             Dim srlNum As String = String.Empty
 
-            dbVict.DevicePID = e.DevicePID
-            dbVict.DeviceVID = e.DeviceVID
-            dbVict.DeviceInstanceID = e.DeviceInstanceID
-            dbVict.DeviceInstancePath = e.DeviceInstancePath
+            enjoyDevice.DevicePID = e.DevicePID
+            enjoyDevice.DeviceVID = e.DeviceVID
+            enjoyDevice.DeviceInstanceID = e.DeviceInstanceID
+            enjoyDevice.DeviceInstancePath = e.DeviceInstancePath
 
-            pubListConnectedEnjoyDevices.Add(dbVict)
+            pubListConnectedEnjoyDevices.Add(enjoyDevice)
             ' A newly plugged base is enabled at once, so its votes are accepted without a further
             ' Enable call.
             If Not enabledIDList.Contains(e.DeviceInstanceID) Then enabledIDList.Add(e.DeviceInstanceID)
@@ -995,10 +993,10 @@ Class Enjoy
             _port = e.DeviceInstanceID
 
             ' START - Read from the config file - to set the min-max keypad id range.
-            Dim Path As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Dorravo"
-            Dim Tmp As String = System.IO.Path.Combine(Path, "EnjoyKeypadIDMinMaxRanges")
-            If File.Exists(Tmp) Then
-                Using sr As New StreamReader(Tmp)
+            Dim DorravoDir As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Dorravo"
+            Dim rangeFilePath As String = System.IO.Path.Combine(DorravoDir, "EnjoyKeypadIDMinMaxRanges")
+            If File.Exists(rangeFilePath) Then
+                Using sr As New StreamReader(rangeFilePath)
                     While (Not sr.EndOfStream)
                         Dim str As String = sr.ReadLine()
                         Dim words() As String = str.Split(",")
@@ -1040,15 +1038,15 @@ Class Enjoy
         Try
             ' Only a base known in pubListConnectedEnjoyDevices is handled. An unknown ID is
             ' ignored.
-            Dim dbVict = pubListConnectedEnjoyDevices.Find(Function(cus) cus.DeviceInstanceID = e.DeviceInstanceID)
+            Dim enjoyDevice = pubListConnectedEnjoyDevices.Find(Function(device) device.DeviceInstanceID = e.DeviceInstanceID)
 
-            If Not dbVict Is Nothing Then
-                If enabledIDList.Contains(dbVict.DeviceInstanceID) Then
-                    enabledIDList.Remove(dbVict.DeviceInstanceID)
+            If Not enjoyDevice Is Nothing Then
+                If enabledIDList.Contains(enjoyDevice.DeviceInstanceID) Then
+                    enabledIDList.Remove(enjoyDevice.DeviceInstanceID)
                 End If
 
-                If connectedIDList.Contains(dbVict.DeviceInstanceID) Then
-                    connectedIDList.Remove(dbVict.DeviceInstanceID)
+                If connectedIDList.Contains(enjoyDevice.DeviceInstanceID) Then
+                    connectedIDList.Remove(enjoyDevice.DeviceInstanceID)
 
                     ' The status becomes Disconnected only when the last connected base goes away.
                     ' The field is set directly, so no property logic runs.
@@ -1056,18 +1054,18 @@ Class Enjoy
                         _status = Enums.BaseStatus.Disconnected
                     End If
 
-                    pubListConnectedEnjoyDevices.Remove(dbVict)
+                    pubListConnectedEnjoyDevices.Remove(enjoyDevice)
 
                     Dim srlNum As String = String.Empty
                     ' The serial number is read before the forced disconnect so it can be reported
                     ' in OnBaseDisconnect. The base ID is always reported as 0.
-                    apiBaseConnection.ReadDeviceSerialNumber(dbVict.DeviceInstanceID, srlNum, False)
+                    apiBaseConnection.ReadDeviceSerialNumber(enjoyDevice.DeviceInstanceID, srlNum, False)
 
                     Dim myThread As New System.Threading.Thread(AddressOf disconnectLocal)
                     myThread.IsBackground = True
                     myThread.SetApartmentState(System.Threading.ApartmentState.STA)
 
-                    myThread.Start(dbVict.DeviceInstanceID)
+                    myThread.Start(enjoyDevice.DeviceInstanceID)
 
                     myThread.Join()
 
@@ -1104,26 +1102,26 @@ Class Enjoy
         End Try
     End Sub
 
-    Public Function GetConnectedUsbDrives() As List(Of rf21x_api_csharp.EnjoyEventArgs)
+    Public Function GetConnectedEnjoyBases() As List(Of rf21x_api_csharp.EnjoyEventArgs)
         Dim iCount As Integer = 0
-        Dim ULSerialNumber As StringBuilder = New StringBuilder()
+        Dim hidSerialNumber As StringBuilder = New StringBuilder()
 
-        GetConnectedUsbDrives = New List(Of rf21x_api_csharp.EnjoyEventArgs)
+        GetConnectedEnjoyBases = New List(Of rf21x_api_csharp.EnjoyEventArgs)
         Dim enjoyObj As rf21x_api_csharp.EnjoyEventArgs = Nothing
         Try
 
             ' Bases are enumerated by index until GetHidSerialNumber returns False. A blank serial
             ' is skipped, but the index still advances past it.
-            While apiBaseConnection.GetHidSerialNumber(iCount, ULSerialNumber, 100)
-                If Not String.IsNullOrWhiteSpace(ULSerialNumber.ToString()) Then
+            While apiBaseConnection.GetHidSerialNumber(iCount, hidSerialNumber, 100)
+                If Not String.IsNullOrWhiteSpace(hidSerialNumber.ToString()) Then
                     enjoyObj = New rf21x_api_csharp.EnjoyEventArgs()
-                    enjoyObj.DeviceInstanceID = "hid://" & ULSerialNumber.ToString
-                    GetConnectedUsbDrives.Add(enjoyObj)
+                    enjoyObj.DeviceInstanceID = "hid://" & hidSerialNumber.ToString
+                    GetConnectedEnjoyBases.Add(enjoyObj)
                 End If
                 ' We have to reset bacause Else the first enjoy base serial stays in the stringbuilder and adds to the second enjoy base seial.
                 ' So that enjoy base serial number = serial no1 + serial no2
                 iCount += 1
-                ULSerialNumber = New StringBuilder()
+                hidSerialNumber = New StringBuilder()
             End While
         Catch ex As Exception
             Logging.Log(MethodBase.GetCurrentMethod().DeclaringType.Name + "." + MethodBase.GetCurrentMethod().Name, " - Exception: " & ex.Message, "Details: " & ex.StackTrace, Enums.LogType.Errors)
@@ -1194,13 +1192,10 @@ Class Enjoy
     End Function
 
     Public Function SetKeypadID(ByVal portAddress As String, ByVal keypadID As Integer) As Integer
-        Dim setKeypadIDStatus As Integer = False
         If apiBaseConnection Is Nothing Then
             apiBaseConnection = New rf21x_api_csharp.rf21x_api_Base
         End If
-        setKeypadIDStatus = apiBaseConnection.SetKeypadId(portAddress, keypadID)
-
-        Return setKeypadIDStatus
+        Return apiBaseConnection.SetKeypadId(portAddress, keypadID)
     End Function
 
     ''' <summary>
