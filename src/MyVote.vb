@@ -153,7 +153,7 @@ Partial Friend Class MyVote
 
     Private connectedIDList As List(Of String)
     Private enabledIDList As List(Of String)
-    Private responseList As List(Of String)
+    Private reportedIDList As List(Of String)
     Private countZero As Integer
     Private raiseOnBaseProperty As Boolean
     Private raiseReopenBaseConnection As Boolean
@@ -265,19 +265,19 @@ Partial Friend Class MyVote
         ' Reads the decimal digits of keyID as hexadecimal. For example, keyID 12 gives "12",
         ' which gives 18, and keyID 100 gives 256. Only a non-negative keyID of up to eight digits
         ' parses. A longer one overflows Int32 and throws before the vote is stored.
-        Dim dec As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
+        Dim keypadSerial As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
 
         ' Responses are added under a lock on the list itself. Any code reading VoteList should
         ' lock on the same object, because the property returns this live list and not a copy.
         SyncLock _voteList
             _voteList.Add(
-            Utility.CreateVote(sendStatus.ToString(), keyID, dec, 0)
+            Utility.CreateVote(sendStatus.ToString(), keyID, keypadSerial, 0)
             )
 
         End SyncLock
         ' Config.SessionID is the slideIndex set when polling was opened, so every response is
         ' tagged with the current slide.
-        RaiseEvent OnKeypadResponse(Config.SessionID, "", 0, 0, keyID, dec, 0, 0, 0, 0, "")
+        RaiseEvent OnKeypadResponse(Config.SessionID, "", 0, 0, keyID, keypadSerial, 0, 0, 0, 0, "")
 
     End Sub
 
@@ -287,13 +287,13 @@ Partial Friend Class MyVote
         ' matched an entry in enabledIDList, Long.Parse receives one of the stored ID strings.
         If enabledIDList.Contains(baseTag) Then
 
-            Dim dec As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
+            Dim keypadSerial As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
             SyncLock _voteList
                 _voteList.Add(
-                    Utility.CreateVote(keyValue.ToString(), keyID, dec, keyTime)
+                    Utility.CreateVote(keyValue.ToString(), keyID, keypadSerial, keyTime)
                 )
             End SyncLock
-            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, dec, keyTime, 0, 0, 0, keyValue)
+            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, keypadSerial, keyTime, 0, 0, 0, keyValue)
 
         End If
 
@@ -303,13 +303,13 @@ Partial Friend Class MyVote
 
         If enabledIDList.Contains(baseTag) Then
 
-            Dim dec As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
+            Dim keypadSerial As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
             SyncLock _voteList
                 _voteList.Add(
-                    Utility.CreateVote(keyValue.ToString(), keyID, dec, keyTime)
+                    Utility.CreateVote(keyValue.ToString(), keyID, keypadSerial, keyTime)
                 )
             End SyncLock
-            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, dec, keyTime, 0, 0, 0, keyValue)
+            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, keypadSerial, keyTime, 0, 0, 0, keyValue)
 
         End If
 
@@ -319,13 +319,13 @@ Partial Friend Class MyVote
 
         If enabledIDList.Contains(baseTag) Then
 
-            Dim dec As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
+            Dim keypadSerial As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
             SyncLock _voteList
                 _voteList.Add(
-                    Utility.CreateVote(keyValue.ToString(), keyID, dec, keyTime)
+                    Utility.CreateVote(keyValue.ToString(), keyID, keypadSerial, keyTime)
                 )
             End SyncLock
-            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, dec, keyTime, 0, 0, 0, keyValue)
+            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, keypadSerial, keyTime, 0, 0, 0, keyValue)
 
         End If
 
@@ -335,13 +335,13 @@ Partial Friend Class MyVote
 
         If enabledIDList.Contains(baseTag) Then
 
-            Dim dec As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
+            Dim keypadSerial As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
             SyncLock _voteList
                 _voteList.Add(
-                    Utility.CreateVote(keyValue.ToString(), keyID, dec, 0)
+                    Utility.CreateVote(keyValue.ToString(), keyID, keypadSerial, 0)
                 )
             End SyncLock
-            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, dec, 0, 0, 0, 0, keyValue)
+            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, keypadSerial, 0, 0, 0, 0, keyValue)
 
         End If
 
@@ -351,14 +351,14 @@ Partial Friend Class MyVote
 
         If enabledIDList.Contains(baseTag) Then
 
-            Dim dec As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
+            Dim keypadSerial As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
             SyncLock _voteList
                 ' The stored vote gets time 0, while the raised event carries keyTime.
                 _voteList.Add(
-                    Utility.CreateVote(keyValue.ToString(), keyID, dec, 0)
+                    Utility.CreateVote(keyValue.ToString(), keyID, keypadSerial, 0)
                 )
             End SyncLock
-            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, dec, keyTime, 0, 0, 0, keyValue)
+            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, keypadSerial, keyTime, 0, 0, 0, keyValue)
 
         End If
 
@@ -368,13 +368,13 @@ Partial Friend Class MyVote
 
         If enabledIDList.Contains(baseTag) Then
 
-            Dim dec As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
+            Dim keypadSerial As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
             SyncLock _voteList
                 _voteList.Add(
-                    Utility.CreateVote(keyValue.ToString(), keyID, dec, keyTime)
+                    Utility.CreateVote(keyValue.ToString(), keyID, keypadSerial, keyTime)
                 )
             End SyncLock
-            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, dec, keyTime, 0, 0, 0, keyValue)
+            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, keypadSerial, keyTime, 0, 0, 0, keyValue)
 
         End If
 
@@ -384,13 +384,13 @@ Partial Friend Class MyVote
 
         If enabledIDList.Contains(baseTag) Then
 
-            Dim dec As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
+            Dim keypadSerial As Integer = Convert.ToInt32(Convert.ToString(keyID), 16)
             SyncLock _voteList
                 _voteList.Add(
-                    Utility.CreateVote(keyValue.ToString(), keyID, dec, 0)
+                    Utility.CreateVote(keyValue.ToString(), keyID, keypadSerial, 0)
                 )
             End SyncLock
-            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, dec, 0, 0, 0, 0, keyValue)
+            RaiseEvent OnKeypadResponse(Config.SessionID, "", Long.Parse(baseTag), 0, keyID, keypadSerial, 0, 0, 0, 0, keyValue)
 
         End If
 
@@ -468,11 +468,11 @@ Partial Friend Class MyVote
         End If
 
         ' Every notification is tallied here, whatever its state, toward the reopen trigger below.
-        ' responseList and countZero are reset only by OpenBaseConnection, and countZero also by
+        ' reportedIDList and countZero are reset only by OpenBaseConnection, and countZero also by
         ' Connect paths that clear it.
         If baseID > 0 Then
-            If Not responseList.Contains(baseID) Then
-                responseList.Add(baseID)
+            If Not reportedIDList.Contains(baseID) Then
+                reportedIDList.Add(baseID)
             End If
         Else
             countZero += 1
@@ -482,7 +482,7 @@ Partial Friend Class MyVote
         ' range SetConfig allows, or more than 8 notifications carrying base ID 0. For example,
         ' IDs 1 through 8 reporting once each will trigger it, but IDs 1 through 7 reporting many
         ' times will not.
-        If (responseList.Count = 8 Or countZero > 8) AndAlso raiseReopenBaseConnection Then
+        If (reportedIDList.Count = 8 Or countZero > 8) AndAlso raiseReopenBaseConnection Then
             countZero = 0
             raiseReopenBaseConnection = False
             RaiseEvent ReopenBaseConnection()
@@ -493,7 +493,7 @@ Partial Friend Class MyVote
 
     Private Sub OpenBaseConnection()
         countZero = 0
-        responseList.Clear()
+        reportedIDList.Clear()
         Dim strConnectedIDs As String = String.Empty
         ' BaseModelInfo is detached for the first Open and attached again afterwards. This keeps
         ' exactly one subscription however often the connection is reopened. It also means

@@ -16,7 +16,7 @@ Partial Friend Class MyVote
         _voteList = New List(Of Response)
         connectedIDList = New List(Of String)
         enabledIDList = New List(Of String)
-        responseList = New List(Of String)
+        reportedIDList = New List(Of String)
         previousQuestionType = Enums.QuestionType.None
         currentQuestionType = Enums.QuestionType.None
 
