@@ -1219,10 +1219,8 @@ Public Class BaseController
     ''' <remarks></remarks>
     Private Sub Port_OnBaseProperties(ByVal portAddress As String, ByVal baseID As Long, ByVal baseAddress As Long, ByVal baseFirmwareMajor As Long, ByVal baseFirmwareMinor As Long, ByVal baseSerialNumber As String, ByVal PollingMode As Long, ByRef PollingGroups As PollingGroup)
         Try
-            Dim pBaseType As String = String.Empty
             Dim isBaseLicensed As Boolean = False
             Dim myVoteBaseConnected As Integer = 0
-            Dim openBase As Boolean = False
 
 
             ' A base that reports no port address is keyed by its numeric base ID instead. That
@@ -1624,8 +1622,7 @@ Public Class BaseController
     ''' Retries until Utility.GetPollID returns an ID that is not already a key of _pollDictionary.
     ''' </summary>
     Private Function GetUniquePollID() As String
-        Dim rtnPollID As String = String.Empty
-        rtnPollID = Utility.GetPollID()
+        Dim rtnPollID As String = Utility.GetPollID()
         While IsPollIDExists(rtnPollID)
             rtnPollID = Utility.GetPollID()
         End While
@@ -1995,7 +1992,6 @@ Public Class BaseController
                             DisconnectAllBaseInList(Enums.BaseType.MyVote)
                             _enjoyVoteBaseCounter = 0
                         ElseIf portAddress = ENJOY_KEY Then
-                            Dim enjoyIBase As Enjoy = CType(ibaseObject, Enjoy)
                             DisconnectAllBaseInList(Enums.BaseType.Enjoy)
                         Else
                             'Remove Event Handlers for the port Base.
@@ -2514,11 +2510,9 @@ Public Class BaseController
 
     Public Function OpenPolling(ByVal maxResponseValue As Integer) As String
         CheckPollingOpen()
-        Dim rtnPollID As String = String.Empty
         Dim Choice As New QuestionTypes.Choice
         Choice.Options = maxResponseValue
-        rtnPollID = OpenPolling(Choice)
-        Return rtnPollID
+        Return OpenPolling(Choice)
     End Function
 
     Public Function OpenPolling(ByVal Choice As QuestionTypes.Choice) As String
