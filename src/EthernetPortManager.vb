@@ -71,7 +71,6 @@ Friend Class EthernetPortManager
         If bytesTotal > available Then bytesTotal = available
         If bytesTotal < 0 Then bytesTotal = 0
         Dim incomingBytes(bytesTotal - 1) As Byte
-        Dim FirstRun As Boolean = False
 
         If objParsingState = Enums.ParsingState.IDLE Then
             objParsingState = Enums.ParsingState.IDLE
@@ -236,8 +235,6 @@ Friend Class EthernetPortManager
 
             Dim buffersAtLeastOneMessage As Boolean = False
 
-            Dim intReturn As Integer = 1
-
             ' IDLE is the only state, so this check always passes.
             If objParsingState = Enums.ParsingState.IDLE Then
                 objParsingState = Enums.ParsingState.IDLE
@@ -317,12 +314,12 @@ Friend Class EthernetPortManager
                 Dim keypadAddress As Integer
 
 
-                Dim MULT As Integer = 100
+                Dim groupSize As Integer = 100
                 groupNum = CInt(objPayload.Item(Enums.PayloadByte.KeypadResponseData_KeypadGroup))
                 keypadAddr = CInt(objPayload.Item(Enums.PayloadByte.KeypadResponseData_KeypadAddress))
                 ' Group 2, address 15 gives keypad 215, which matches the 100-wide blocks in
                 ' SetPollingGroups.
-                keypadAddress = (groupNum * MULT) + keypadAddr
+                keypadAddress = (groupNum * groupSize) + keypadAddr
 
                 ' Config.SessionID is passed as responseSlideIndex.
                 RaiseEvent OnKeypadResponse(Config.SessionID,
@@ -394,6 +391,3 @@ Friend Class EthernetPortManager
 #End Region
 
 End Class
-
-#Region " Payload Class "
-#End Region

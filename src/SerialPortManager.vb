@@ -171,7 +171,7 @@ Friend Class SerialPortManager
         objPayload(Enums.PayloadByte.SessionKeypadOptions_PollingGroups) = CByte(tempKeypadConfig)
         ' Both keypad masks and the configuration options are cleared. Because the payload is
         ' shared, this undoes masks set by SendSessionKeypadOptions.
-        objPayload(Enums.PayloadByte.SessionKeypadOptions_KeypadMaskA) = CByte(0)
+        objPayload(Enums.PayloadByte.SessionKeypadOptions_KeypadMaskA) = 0
         objPayload(Enums.PayloadByte.SessionKeypadOptions_KeypadMaskB) = 0
         objPayload(Enums.PayloadByte.SessionKeypadOptions_ConfigurationOptions1) = 0
 
@@ -276,13 +276,11 @@ Friend Class SerialPortManager
     ''' <remarks></remarks>
     Private Sub ProcessBuffer()
         Dim returnPayload As Boolean
-        Dim totaKeypadCount As Integer
-        Dim vote As Integer
+        Dim index As Integer
         Dim currentByte As Byte
 
         Dim isRecievedMessageComplete As Boolean = False
         Dim isMoveNextWindow As Boolean = False
-        totaKeypadCount = 1
         ' Each pass feeds one byte to the payload. The loop ends only when the buffered bytes run
         ' out or vote events are turned off.
         While Not isMoveNextWindow
@@ -362,15 +360,14 @@ Friend Class SerialPortManager
                 ' to 50 move to 1 to 10. ParsingCurrent is then set past the copied bytes, so
                 ' bytes already fed to the payload are not fed again, and the loop ends until the
                 ' next chunk arrives.
-                Dim j As Integer = 1
-                For vote = j To ParsingLast - ParsingFirst + 1
+                For index = 1 To ParsingLast - ParsingFirst + 1
                     SyncLock ParsingBuffer
-                        ParsingBuffer(vote) = ParsingBuffer(ParsingFirst + vote - 1)
+                        ParsingBuffer(index) = ParsingBuffer(ParsingFirst + index - 1)
                     End SyncLock
                 Next
                 ParsingFirst = 1
-                ' The For leaves vote one past the last index copied.
-                ParsingLast = vote - 1
+                ' The For leaves index one past the last index copied.
+                ParsingLast = index - 1
                 ParsingCurrent = ParsingLast + 1
                 isMoveNextWindow = True
             End If
@@ -392,7 +389,6 @@ Friend Class SerialPortManager
     Private Sub ResetBase()
 
         SyncLock ParsingBuffer
-            ReDim ParsingBuffer(0)
             ReDim ParsingBuffer(100000)
             ParsingFirst = 1
             ParsingCurrent = 1
