@@ -11,10 +11,7 @@ Friend Class DTOSerialBaseProperties
     Private _readBufferSize As Integer = 1024
     Private _baudRate As Integer = 115200
     Private _dataBits As Integer = 8
-    ''' <summary>
-    ''' -1 is the SerialPort.InfiniteTimeout value.
-    ''' </summary>
-    Private _readTimeout As Integer = -1
+    Private _readTimeout As Integer = SerialPort.InfiniteTimeout
     Private _writeTimeout As Integer = 500
     ''' <summary>
     ''' Starts Disconnected; this class never changes it, so the holder must update it.
