@@ -63,7 +63,7 @@ Public Class BaseController
     Private _enjoyVoteBaseCounter As Integer = 0
     Private _enjoyVoteBaseConnected As Integer = 0
 
-    'We use these flags to decude if the base intialzition is complete and can fire OnHardwareInitialzationComplete() event.
+    'We use these flags to decide if the base initialization is complete and can fire the HardwareInitializationComplete event.
     Private _myVoteInitializationComplete As Boolean = False
     ''' <summary>
     ''' All three flags must be True at once for HardwareInitializationComplete to fire, and
